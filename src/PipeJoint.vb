@@ -101,7 +101,7 @@ Public Class PipeJoint
         Dim objImage As Image
         Try
             Select Case mStyle
-                Case PipeJointStyles.Small
+                Case PipeJointStyles.Tight
                     ' The hidden picture boxes only hold the two source images and are never
                     ' shown.
                     objImage = PictureBox1.Image
