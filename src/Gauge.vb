@@ -428,8 +428,8 @@ Public Class Gauge
 
                         l = SigDigits(CStr(mMin), mSD)
                         m = SigDigits(CStr((mMin + mMax) / 2), mSD)
-                        lm = SigDigits(CStr((mMin + mMax) / 4), mSD)
-                        hm = SigDigits(CStr(3 * (mMin + mMax) / 4), mSD)
+                        lm = SigDigits(CStr(mMin + (mMax - mMin) / 4), mSD)
+                        hm = SigDigits(CStr(mMin + 3 * (mMax - mMin) / 4), mSD)
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Font.Size / 2)
                         g.DrawString(m, Me.Font, daBrush, (myWidth / 2 - (mWidth * 2)) - (Font.Size * (Len(m) - 0)), -Font.Size / 2)
 
@@ -460,8 +460,8 @@ Public Class Gauge
                         Dim ph, pw As Integer
                         Dim l, m, lm, hm As String
                         l = SigDigits(CStr(mMin), mSD)
-                        m = SigDigits(CStr(2 * (mMin + mMax) / 3), mSD)
-                        lm = SigDigits(CStr((mMin + mMax) / 3), mSD)
+                        m = SigDigits(CStr(mMin + 2 * (mMax - mMin) / 3), mSD)
+                        lm = SigDigits(CStr(mMin + (mMax - mMin) / 3), mSD)
                         hm = SigDigits(CStr(mMax), mSD)
 
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Me.Font.Size)

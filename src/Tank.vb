@@ -304,7 +304,7 @@ Public Class Tank
         If mMax - mMin > 0 Then
             ' The full span fills 80% of the height. With Min 0, Max 100, a value of 50 and a
             ' height of 148: 50 / 100 * 118.4 = 59.2, rounded to 59.
-            mTotalH = (iVal / ((mMax - mMin))) * (myHeight * 0.8)
+            mTotalH = ((iVal - mMin) / ((mMax - mMin))) * (myHeight * 0.8)
         Else
             mTotalH = 0
         End If
