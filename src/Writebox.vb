@@ -251,6 +251,13 @@ Public Class Writebox : Inherits TextBox
         End Set
     End Property
 
+    Private Sub Writebox_HandleCreated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.HandleCreated
+        ' A TextBox has no Load event; this is the first point where DesignMode is known. A
+        ' recreated handle keeps the License already made.
+        If Me.DesignMode Or Not IsNothing(myLicense) Then Exit Sub
+        myLicense = New License
+    End Sub
+
     Private Sub Writebox_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         Try
 
