@@ -142,14 +142,15 @@ System.ComponentModel.DescriptionAttribute(""), _
     End Sub
     ''' <summary>
     ''' Only a "DEMO" licence type, ignoring case and surrounding spaces, and only at run time,
-    ''' disables the control. Hiding the buttons stops any further stepping.
+    ''' disables the control. Hiding the buttons stops any further stepping; the banner is painted
+    ''' after, so it is not hidden behind them.
     ''' </summary>
     Private Sub myLicense_LicenseExpired(ByVal lType As String) Handles myLicense.LicenseExpired
         If UCase(Trim(lType)) = "DEMO" And Not Me.DesignMode Then
             bExpired = True
-            PaintBackground()
             cmdInc.Visible = False
             cmdDec.Visible = False
+            PaintBackground()
         End If
     End Sub
     <System.ComponentModel.Category("Appearance"), _
