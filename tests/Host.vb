@@ -28,9 +28,9 @@ Module Host
 
     ''' <summary>What the control shows on screen now.</summary>
     Function Snap(ByVal c As Control) As Bitmap
-        Dim bmp As New Bitmap(c.Width, c.Height)
+        Dim bmp As New Bitmap(c.ClientSize.Width, c.ClientSize.Height)
         Using g As Graphics = Graphics.FromImage(bmp)
-            g.CopyFromScreen(c.PointToScreen(Point.Empty), Point.Empty, c.Size)
+            g.CopyFromScreen(c.PointToScreen(Point.Empty), Point.Empty, c.ClientSize)
         End Using
         Return bmp
     End Function
