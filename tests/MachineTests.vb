@@ -11,7 +11,7 @@ Public Class MachineTests
 
     <Fact>
     Sub RotaryValveRotorTurnsWhileActive()
-        Dim v As New RotaryValve
+        Dim v As New RotaryValve With {.ForeColor = Color.SlateGray}
         ' A rotor whose halves differ, so its turning shows.
         Dim rotor As New Bitmap(36, 36)
         Using g As Graphics = Graphics.FromImage(rotor)
@@ -21,6 +21,7 @@ Public Class MachineTests
         CType(Part(v, "PictureBox2"), PictureBox).Image = rotor
         Using f As Form = Show(v)
             v.Active = True
+            AssertColor(Color.SlateGray, Pixel(v, 10, 35))
             ' The rotor sits in the lower half at Angle 0: (20, 42) to (60, 82).
             Assert.Equal(2, Watch(v, 28, 56, 12).Select(Function(c) c.R > 128).Distinct().Count())
             v.Active = False

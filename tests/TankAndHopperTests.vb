@@ -49,14 +49,14 @@ Public Class TankAndHopperTests
     ''' </summary>
     <Fact>
     Sub HopperShowsValuesRoundedWithTheirSuffixes()
-        Dim h As New Hopper With {.DecimalPlaces = 1, .Suffix = "kg", .SetpointSuffix = "t", .HopperColor = Color.Gray}
+        Dim h As New Hopper With {.DecimalPlaces = 1, .Suffix = "kg", .SetpointSuffix = "t", .HopperColor = Color.Goldenrod}
         Using f As Form = Show(h)
             h.SetpointValue = 7.26
             h.Value = 12.345
             Assert.Equal(7.3, h.SetpointValue)
             Assert.Equal(12.3, h.Value)
             Dim shot As Bitmap = Snap(h)
-            AssertColor(Color.Gray, shot.GetPixel(5, 80))
+            AssertColor(Color.Goldenrod, shot.GetPixel(5, 80))
             Dim size As Single = h.Font.Size
             For Each row In {New With {.Y = 44.0F, .Right = "12.3 kg", .Wrong = {"12.345 kg", "12.3 t", "12 kg"}},
                              New With {.Y = 17.6F, .Right = "7.3 t", .Wrong = {"7.26 t", "7.3 kg"}}}
