@@ -206,7 +206,7 @@ Public Class PipeJoint
                                 Case PipeJointAngles.Angle0
                                     ' A horizontal pipe takes its thickness from Height and a
                                     ' vertical one from Width. For a horizontal pipe 20 high,
-                                    ' Large makes the elbow 44x44 (20 * 2.22) and Small makes it
+                                    ' Large makes the elbow 44x44 (20 * 2.22) and Tight makes it
                                     ' 30x30 (20 * 1.5).
                                     If pipe.Angle = PipeAngles.Angle0 Or pipe.Angle = PipeAngles.Angle180 Then
                                         If mStyle = PipeJointStyles.Large Then
