@@ -17,7 +17,10 @@ Public Class PipeTests
     Sub AnimateMovesTheFlowMarkers()
         Dim p As New PipeControl With {.ForeColor = Color.Blue, .Animate = True}
         ' The markers on the pipe's centre line.
-        Dim markers = Function() Enumerable.Range(0, 150).Select(Function(x) Near(Color.Blue, Pixel(p, x, 8), 40)).ToArray()
+        Dim markers = Function()
+                          Dim shot As Bitmap = Snap(p)
+                          Return Enumerable.Range(0, 150).Select(Function(x) Near(Color.Blue, shot.GetPixel(x, 8), 40)).ToArray()
+                      End Function
         Using f As Form = Show(p)
             Wait(200)
             Dim before As Boolean() = markers()
