@@ -59,19 +59,19 @@ Public Class GaugeTests
     ''' its top 75 and bottom 125, the 270 dial its top 83 and right 117.
     ''' </summary>
     <Theory>
-    <InlineData(GaugeAngles.Angle360, "75", "50", -1.0, -80.0, 0.0)>
-    <InlineData(GaugeAngles.Angle360, "125", "150", -1.5, 80.0, -1.5)>
-    <InlineData(GaugeAngles.Angle270, "83", "67", -1.5, -80.0, 0.0)>
-    <InlineData(GaugeAngles.Angle270, "117", "133", -3.0, 0.0, -1.0)>
-    Sub ScaleLabelsMeasureFromMin(ByVal angle As GaugeAngles, ByVal right As String, ByVal wrong As String, ByVal xFont As Double, ByVal y As Double, ByVal yFont As Double)
+    <InlineData(GaugeAngles.Angle360, "75", "50", 0.0, -1.0, -80.0, 0.0)>
+    <InlineData(GaugeAngles.Angle360, "125", "150", 0.0, -1.5, 80.0, -1.5)>
+    <InlineData(GaugeAngles.Angle270, "83", "67", 0.0, -1.5, -80.0, 0.0)>
+    <InlineData(GaugeAngles.Angle270, "117", "133", 80.0, -3.0, 0.0, -1.0)>
+    Sub ScaleLabelsMeasureFromMin(ByVal angle As GaugeAngles, ByVal right As String, ByVal wrong As String, ByVal x0 As Double, ByVal xFont As Double, ByVal y As Double, ByVal yFont As Double)
         Dim g As New Gauge With {.Height = 200, .Angle = angle, .Min = 50, .Max = 150, .ForeColor = Color.Blue}
         Using f As Form = Show(g)
             g.Value = 50
             Dim shot As Bitmap = Snap(g)
             Dim size As Single = g.Font.Size
-            ' Positions from the dial's centre (100, 100), as the Gauge places them; the 270 dial's
-            ' right label sits 80 px right of the centre.
-            Dim x As Single = CSng(100 + xFont * size + If(angle = GaugeAngles.Angle270 AndAlso y = 0, 80, 0))
+            ' Positions from the dial's centre (100, 100), in pixels plus font sizes, as the Gauge
+            ' places them.
+            Dim x As Single = CSng(100 + x0 + xFont * size)
             Dim top As Single = CSng(100 + y + yFont * size)
             Dim region As New Rectangle(CInt(x) - 2, CInt(top), CInt(size * 4), g.Font.Height + 2)
             Dim hit As Integer = TextMisses(shot, region, right, g.Font, x, top, Color.Blue)
