@@ -468,130 +468,130 @@ Public Class PipeSplit
         Dim r1, r2 As Rectangle
         Dim i As Double
         Dim rPipe As PipeSplitAngles
-        i = 2.5
-        If cDate4 < Now Then
-            cDate4 = Now.AddMilliseconds(500)
-            cNum4 = 0
-        End If
-        ' This routine has no Try, so a failure here reaches the handler in
-        ' PipeSplit_LocationChanged and is shown in a message box. Such a failure could be a
-        ' missing parent form or a non-PipeControl match.
-        For Each iControl In Me.ParentForm.Controls
-            If InStr(UCase(iControl.ToString), "PIPECONTROL") > 0 Then
-                r1 = New Rectangle(Me.Left, Me.Top, Me.Width, Me.Height)
-                r2 = New Rectangle(iControl.Left, iControl.Top, iControl.Width, iControl.Height)
-                If r1.IntersectsWith(r2) Then
-                    'Pipe intersection detected
-                    iPipe = iControl
-                    rPipe = Angle()
-                    Select Case rPipe
-                        Case PipeSplitAngles.Angle0
-                            If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
-                                If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) Then
-                                    ' Example: a pipe 20 high gives a 50 x 50 diverter.
-                                    Me.Height = iPipe.Height * i
-                                    Me.Width = iPipe.Height * i
-                                    ' The -1 and +1 terms throughout this routine make the piece
-                                    ' overlap the pipe end by one pixel.
-                                    Me.Left = iPipe.Left + iPipe.Width - 1
-                                    Me.Top = iPipe.Top - Me.Height + iPipe.Height
-                                Else
-                                    If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
+        Try
+            i = 2.5
+            If cDate4 < Now Then
+                cDate4 = Now.AddMilliseconds(500)
+                cNum4 = 0
+            End If
+            For Each iControl In Me.ParentForm.Controls
+                If InStr(UCase(iControl.ToString), "PIPECONTROL") > 0 Then
+                    r1 = New Rectangle(Me.Left, Me.Top, Me.Width, Me.Height)
+                    r2 = New Rectangle(iControl.Left, iControl.Top, iControl.Width, iControl.Height)
+                    If r1.IntersectsWith(r2) Then
+                        'Pipe intersection detected
+                        iPipe = iControl
+                        rPipe = Angle()
+                        Select Case rPipe
+                            Case PipeSplitAngles.Angle0
+                                If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
+                                    If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) Then
+                                        ' Example: a pipe 20 high gives a 50 x 50 diverter.
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
-                                        Me.Left = iPipe.Left - Me.Width + 1
-                                        Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                        cNum4 = 1
+                                        ' The -1 and +1 terms throughout this routine make the piece
+                                        ' overlap the pipe end by one pixel.
+                                        Me.Left = iPipe.Left + iPipe.Width - 1
+                                        Me.Top = iPipe.Top - Me.Height + iPipe.Height
                                     Else
-                                        If cNum4 <> 1 Then
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
                                             Me.Height = iPipe.Height * i
                                             Me.Width = iPipe.Height * i
                                             Me.Left = iPipe.Left - Me.Width + 1
-                                            Me.Top = iPipe.Top - Me.Height + iPipe.Height
-                                            cNum4 = 2
+                                            Me.Top = iPipe.Top - (iPipe.Height * 0.1)
+                                            cNum4 = 1
+                                        Else
+                                            If cNum4 <> 1 Then
+                                                Me.Height = iPipe.Height * i
+                                                Me.Width = iPipe.Height * i
+                                                Me.Left = iPipe.Left - Me.Width + 1
+                                                Me.Top = iPipe.Top - Me.Height + iPipe.Height
+                                                cNum4 = 2
+                                            End If
                                         End If
                                     End If
                                 End If
-                            End If
-                        Case PipeSplitAngles.Angle90
-                            If Not (iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180) Then
-                                If Me.Top > iPipe.Top + (iPipe.Height / 2) Then
-                                    Me.Height = iPipe.Width * i
-                                    Me.Width = iPipe.Width * i
-                                    Me.Left = iPipe.Left - (iPipe.Width * 0.1)
-                                    Me.Top = iPipe.Top + iPipe.Height - 1
-                                Else
-                                    If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
-                                        Me.Height = iPipe.Width * i
-                                        Me.Width = iPipe.Width * i
-                                        Me.Left = iPipe.Left - (iPipe.Width * 0.1)
-                                        Me.Top = iPipe.Top - Me.Height + 1
-                                        cNum4 = 1
-                                    Else
-                                        If cNum4 <> 1 Then
-                                            Me.Height = iPipe.Width * i
-                                            Me.Width = iPipe.Width * i
-                                            Me.Left = iPipe.Left - (iPipe.Width * 1.5)
-                                            Me.Top = iPipe.Top - Me.Height + 1
-                                            cNum4 = 2
-                                        End If
-                                    End If
-                                End If
-                            End If
-                        Case PipeSplitAngles.Angle180
-                            If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
-                                If Me.Left + (Me.Width / 2) < iPipe.Left + (iPipe.Width / 2) Then
-                                    Me.Height = iPipe.Height * i
-                                    Me.Width = iPipe.Height * i
-                                    Me.Left = iPipe.Left - Me.Width + 1
-                                    Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                Else
-                                    If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
-                                        Me.Height = iPipe.Height * i
-                                        Me.Width = iPipe.Height * i
-                                        Me.Left = iPipe.Left + iPipe.Width - 1
-                                        Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                        cNum4 = 1
-                                    Else
-                                        If cNum4 <> 1 Then
-                                            Me.Height = iPipe.Height * i
-                                            Me.Width = iPipe.Height * i
-                                            Me.Left = iPipe.Left + iPipe.Width - 1
-                                            Me.Top = iPipe.Top - (Me.Height * 0.6)
-                                            cNum4 = 2
-                                        End If
-                                    End If
-                                End If
-                            End If
-                        Case PipeSplitAngles.Angle270
-                            If Not (iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180) Then
-                                If Me.Top < iPipe.Top + (iPipe.Height / 2) Then
-                                    Me.Height = iPipe.Width * i
-                                    Me.Width = iPipe.Width * i
-                                    Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
-                                    Me.Top = iPipe.Top - Me.Height
-                                Else
-                                    If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
+                            Case PipeSplitAngles.Angle90
+                                If Not (iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180) Then
+                                    If Me.Top > iPipe.Top + (iPipe.Height / 2) Then
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                         Me.Top = iPipe.Top + iPipe.Height - 1
-                                        cNum4 = 1
                                     Else
-                                        If cNum4 <> 1 Then
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
                                             Me.Height = iPipe.Width * i
                                             Me.Width = iPipe.Width * i
-                                            Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
-                                            Me.Top = iPipe.Top + iPipe.Height - 1
-                                            cNum4 = 2
+                                            Me.Left = iPipe.Left - (iPipe.Width * 0.1)
+                                            Me.Top = iPipe.Top - Me.Height + 1
+                                            cNum4 = 1
+                                        Else
+                                            If cNum4 <> 1 Then
+                                                Me.Height = iPipe.Width * i
+                                                Me.Width = iPipe.Width * i
+                                                Me.Left = iPipe.Left - (iPipe.Width * 1.5)
+                                                Me.Top = iPipe.Top - Me.Height + 1
+                                                cNum4 = 2
+                                            End If
                                         End If
                                     End If
                                 End If
-                            End If
-                    End Select
+                            Case PipeSplitAngles.Angle180
+                                If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
+                                    If Me.Left + (Me.Width / 2) < iPipe.Left + (iPipe.Width / 2) Then
+                                        Me.Height = iPipe.Height * i
+                                        Me.Width = iPipe.Height * i
+                                        Me.Left = iPipe.Left - Me.Width + 1
+                                        Me.Top = iPipe.Top - (iPipe.Height * 0.1)
+                                    Else
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
+                                            Me.Height = iPipe.Height * i
+                                            Me.Width = iPipe.Height * i
+                                            Me.Left = iPipe.Left + iPipe.Width - 1
+                                            Me.Top = iPipe.Top - (iPipe.Height * 0.1)
+                                            cNum4 = 1
+                                        Else
+                                            If cNum4 <> 1 Then
+                                                Me.Height = iPipe.Height * i
+                                                Me.Width = iPipe.Height * i
+                                                Me.Left = iPipe.Left + iPipe.Width - 1
+                                                Me.Top = iPipe.Top - (Me.Height * 0.6)
+                                                cNum4 = 2
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                            Case PipeSplitAngles.Angle270
+                                If Not (iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180) Then
+                                    If Me.Top < iPipe.Top + (iPipe.Height / 2) Then
+                                        Me.Height = iPipe.Width * i
+                                        Me.Width = iPipe.Width * i
+                                        Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
+                                        Me.Top = iPipe.Top - Me.Height
+                                    Else
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
+                                            Me.Height = iPipe.Width * i
+                                            Me.Width = iPipe.Width * i
+                                            Me.Left = iPipe.Left - (iPipe.Width * 0.1)
+                                            Me.Top = iPipe.Top + iPipe.Height - 1
+                                            cNum4 = 1
+                                        Else
+                                            If cNum4 <> 1 Then
+                                                Me.Height = iPipe.Width * i
+                                                Me.Width = iPipe.Width * i
+                                                Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
+                                                Me.Top = iPipe.Top + iPipe.Height - 1
+                                                cNum4 = 2
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                        End Select
+                    End If
                 End If
-            End If
-        Next
+            Next
+        Catch
+        End Try
     End Sub
     ''' <summary>
     ''' Snaps a three-way piece four times the pipe thickness and holds the side chosen in cNum5 for

@@ -77,17 +77,32 @@ Public Class PipeTests
         Dim pipe As New PipeControl With {.Bounds = New Rectangle(100, 200, 150, 20), .Magnet = False}
         Dim tee As New PipeSplit With {.Style = PipeSplitStyles.TJunction}
         Dim twoWay As New PipeSplit With {.Style = PipeSplitStyles.TwoWay}
+        Dim diverter As New PipeSplit With {.Style = PipeSplitStyles.DiverterValve}
         Dim loose As New PipeSplit With {.Magnet = False}
-        Using f As Form = Show(pipe, tee, twoWay, loose)
+        Using f As Form = Show(pipe, tee, twoWay, diverter, loose)
             tee.Location = New Point(240, 190)
             Assert.Equal(New Rectangle(250, 187, 44, 44), tee.Bounds)
             ' Left of the pipe's centre and below it: the lower left side.
             twoWay.Location = New Point(90, 205)
             Assert.Equal(New Rectangle(20, 194, 80, 80), twoWay.Bounds)
+            ' Right of the pipe's centre: past its right end, 2.5 times its thickness.
+            diverter.Location = New Point(240, 190)
+            Assert.Equal(New Rectangle(249, 170, 50, 50), diverter.Bounds)
             loose.Location = New Point(240, 190)
             Assert.Equal(New Rectangle(240, 190, 64, 56), loose.Bounds)
             tee.SplitColor = Color.Orange
             AssertColor(Color.Orange, Pixel(tee, 22, 22))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Designer code sets Location before Controls.Add. The diverter's snap routine must then return
+    ''' quietly, as its siblings do, or the failure reaches the MsgBox in LocationChanged.
+    ''' </summary>
+    <Fact>
+    Sub DiverterSnapOfASplitOffAFormReturns()
+        Dim split As New PipeSplit With {.Location = New Point(240, 190)}
+        GetType(PipeSplit).GetMethod("Diverter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(split, Nothing)
+        Assert.Equal(New Point(240, 190), split.Location)
     End Sub
 End Class
