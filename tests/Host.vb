@@ -7,7 +7,7 @@ Imports System.Threading
 ''' Hosts controls on a shown form, as a program does, and reads back what reached the screen.
 ''' </summary>
 Module Host
-    Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+    Friend Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
     Function Show(ByVal ParamArray controls() As Control) As Form
         Dim f As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(640, 480)}

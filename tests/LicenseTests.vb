@@ -1,6 +1,6 @@
 Public Class LicenseTests
     Private Shared Sub StartedMinutesAgo(ByVal licence As License, ByVal minutes As Double)
-        licence.GetType().GetField("startTime", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(licence, Now.AddMinutes(-minutes))
+        licence.GetType().GetField("startTime", Hidden).SetValue(licence, Now.AddMinutes(-minutes))
     End Sub
 
     ''' <summary>The banner: black, with red text in its top line.</summary>

@@ -102,7 +102,7 @@ Public Class PipeTests
     <Fact>
     Sub DiverterSnapOfASplitOffAFormReturns()
         Dim split As New PipeSplit With {.Location = New Point(240, 190)}
-        GetType(PipeSplit).GetMethod("Diverter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(split, Nothing)
+        GetType(PipeSplit).GetMethod("Diverter", Hidden).Invoke(split, Nothing)
         Assert.Equal(New Point(240, 190), split.Location)
     End Sub
 End Class
