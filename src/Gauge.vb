@@ -227,7 +227,11 @@ Public Class Gauge
             PaintScreen()
         End Set
     End Property
-    Private Sub PaintScreen(Optional ByVal bNo As Boolean = False)
+    ''' <summary>
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
+    ''' CreateGraphics.
+    ''' </summary>
+    Private Sub PaintScreen(Optional ByVal bNo As Boolean = False, Optional ByVal pg As Graphics = Nothing)
         ' Setters that run before Load only store their value. The first Paint after Load draws
         ' it.
         If Not bLoaded Then Exit Sub
@@ -242,7 +246,7 @@ Public Class Gauge
         Dim i As Integer
         Dim ang1, ang2 As Integer
         Dim gg As Graphics
-        gg = Me.CreateGraphics
+        gg = If(pg, Me.CreateGraphics)
         Dim mypen1, mypen2, mypen3, OKpen, bigpen, littlepen As System.Drawing.Pen
         Dim rect1 As Rectangle
         Dim oKcolor1, oKcolor2, oKcolor3 As Color, bw As Integer
@@ -256,10 +260,12 @@ Public Class Gauge
 
             ' For 90 and 180 dials the arcs start 3 degrees early and sweep 6 more, so they
             ' overrun each end by 3 degrees. For example, a 180 dial draws from -183 with a sweep
-            ' of 186.
+            ' of 186. 270 and 360 dials start at -180.
             If mAngle < 270 Then
                 mStartAngle = -183
                 iangleplus = 6
+            Else
+                mStartAngle = -180
             End If
             mypen1 = New Pen(gColor1, mWidth - (mWidth / 2))
             mypen3 = New Pen(gColor2, mWidth - (mWidth / 2))
@@ -331,6 +337,8 @@ Public Class Gauge
 
             mAngle = mAngle - iangleplus
             '*to stop white line with odd screens
+            whitep.Dispose()
+            mypen2.Dispose()
             whitep = New Pen(Color.Black, mWidth * 0.3)
 
             mypen2 = New Pen(Color.Black, mWidth * 0.6)
@@ -349,14 +357,16 @@ Public Class Gauge
 
             '****Now add NEEDLE
             Try
+                mypen3.Dispose()
+                If daBrush IsNot Nothing Then daBrush.Dispose()
                 mypen3 = New Pen(Me.ForeColor, mWidth - (mWidth / 2))
                 daBrush = New SolidBrush(Me.ForeColor)
                 g.TranslateTransform(myWidth / 2, myHeight / 2)
 
                 ' The needle angle is the value's share of the sweep. For example, Min 0, Max 100
                 ' and value 25 on a 180 dial give 45 degrees clockwise from the start. If Max
-                ' equals Min, the Integer conversion throws and the Catch below skips the needle,
-                ' the labels and the screen copy.
+                ' equals Min, the Integer conversion throws and the Catch below skips the needle
+                ' and the labels; Finally still copies the dial to the screen.
                 angle3 = ((iVal - mMin) / (mMax - mMin)) * mAngle
                 g.RotateTransform(angle3)
 
@@ -489,11 +499,14 @@ Public Class Gauge
 
                 End If
 
+            Catch ex As Exception
+            Finally
                 g.Dispose()
                 gg.DrawImage(bmp, 0, 0, Me.Width, Me.Height)
-                gg.Dispose()
-
-            Catch ex As Exception
+                If pg Is Nothing Then gg.Dispose()
+                For Each d As IDisposable In New IDisposable() {mypen1, mypen2, mypen3, OKpen, bigpen, littlepen, whitep, bBrush, cBrush, daBrush, bmp}
+                    If d IsNot Nothing Then d.Dispose()
+                Next
             End Try
 
         Else
@@ -508,7 +521,10 @@ Public Class Gauge
 
             g.Dispose()
             gg.DrawImage(bmp, 0, 0, Me.Width, Me.Height)
-            gg.Dispose()
+            If pg Is Nothing Then gg.Dispose()
+            blackBrush.Dispose()
+            redBrush.Dispose()
+            bmp.Dispose()
         End If
 
 
@@ -567,7 +583,7 @@ Public Class Gauge
     End Sub
 
     Private Sub Gauge_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintScreen()
+        PaintScreen(pg:=e.Graphics)
 
     End Sub
 

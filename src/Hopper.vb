@@ -128,8 +128,8 @@ Public Class Hopper
             Return myActualSuffix
         End Get
         Set(ByVal Value As String)
-            ' No repaint here, so the new suffix only shows at the next paint.
             myActualSuffix = Value
+            PaintBackground()
         End Set
     End Property
 
@@ -141,16 +141,18 @@ Public Class Hopper
         End Get
         Set(ByVal Value As String)
             mySPSuffix = Value
+            PaintBackground()
         End Set
     End Property
 
 #End Region
 
     ''' <summary>
-    ''' Draws through CreateGraphics rather than the Paint event's Graphics. The tinted picture is
-    ''' composed on an off-screen bitmap and then copied over the whole control.
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
+    ''' CreateGraphics. The tinted picture is composed on an off-screen bitmap and then copied over
+    ''' the whole control.
     ''' </summary>
-    Private Sub PaintBackground()
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         Dim bm As Bitmap
         Dim g As Graphics
         Dim gg As Graphics
@@ -158,8 +160,8 @@ Public Class Hopper
         Dim ia As New System.Drawing.Imaging.ImageAttributes
 
         ' Nothing is drawn before Load has stored the control size, because myWidth and myHeight
-        ' are still 0 until then.
-        If Not bLoaded Then
+        ' are still 0 until then. At zero width or height no bitmap can be made.
+        If Not bLoaded Or Me.Width = 0 Or Me.Height = 0 Then
             Exit Sub
         End If
 
@@ -178,7 +180,7 @@ Public Class Hopper
         g = Graphics.FromImage(bm)
 
         ' Get graphics reference to display to
-        gg = Me.CreateGraphics()
+        gg = If(pg, Me.CreateGraphics())
 
 
         ' If Not expired draw the image
@@ -204,11 +206,11 @@ Public Class Hopper
 
             gg.DrawImage(bm, 0, 0, Me.Width, Me.Height)
 
-            gg.Dispose()
+            If pg Is Nothing Then gg.Dispose()
 
             ' The text must be drawn after the bitmap is copied to the screen, or the picture
             ' would paint over it.
-            DrawText()
+            DrawText(pg)
 
 
             ' Draw expired banner
@@ -229,14 +231,18 @@ Public Class Hopper
 
             gg.DrawImage(bm, 0, 0, Me.Width, Me.Height)
 
-            gg.Dispose()
+            If pg Is Nothing Then gg.Dispose()
+            sb.Dispose()
+            rb.Dispose()
 
         End If
+        bm.Dispose()
+        ia.Dispose()
 
     End Sub
 
-    Function DrawText()
-        Dim gg As Graphics = Me.CreateGraphics()
+    Function DrawText(Optional ByVal pg As Graphics = Nothing)
+        Dim gg As Graphics = If(pg, Me.CreateGraphics())
 
         ' Outer Border
         Dim br As Brush
@@ -277,7 +283,10 @@ Public Class Hopper
         gg.DrawString(mActualText, Me.Font, br3, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(mActualText) / 3)), CSng(Me.Height / 2) - (Me.Font.Size * 1.5))
         gg.DrawString(txt, Me.Font, br2, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(txt) / 3)), CSng(Me.Height / 2))
 
-        gg.Dispose()
+        If pg Is Nothing Then gg.Dispose()
+        br.Dispose()
+        br2.Dispose()
+        br3.Dispose()
 
     End Function
 
@@ -316,7 +325,7 @@ Public Class Hopper
     End Function
 
     Private Sub Hopper_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
 
     Private Sub Hopper_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize

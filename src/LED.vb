@@ -85,14 +85,18 @@ Public Class LED
 
 #End Region
 
-    Private Sub PaintScreen()
+    ''' <summary>
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
+    ''' CreateGraphics.
+    ''' </summary>
+    Private Sub PaintScreen(Optional ByVal pg As Graphics = Nothing)
 
         ' Drawing is skipped until Load has run, so property sets made during initialisation draw
         ' nothing.
         If bLoaded = False Then Exit Sub
-        ' This Graphics object is created here and must be disposed at the end of the method on
-        ' both branches.
-        Dim g As Graphics = Me.CreateGraphics
+        ' A Graphics object created here must be disposed at the end of the method on both
+        ' branches.
+        Dim g As Graphics = If(pg, Me.CreateGraphics)
 
         If bExpired = False Then
             ' PictureBox1 is hidden. It only holds the source picture, which is tinted and
@@ -111,20 +115,23 @@ Public Class LED
             g.DrawImage(LEDImage, New Rectangle(0, 0, Me.Width, Me.Height), _
                         0, 0, LEDImage.Width, LEDImage.Height, _
                         GraphicsUnit.Pixel, imgAttr)
+            imgAttr.Dispose()
 
         Else
             Dim mySB As New SolidBrush(Color.Black)
             Dim myGB As New SolidBrush(Color.Red)
             g.FillRectangle(mySB, New RectangleF(0, 0, Me.Width, Me.Height))
             g.DrawString("DEMO EXPIRED", Me.Font, myGB, 0, 0)
+            mySB.Dispose()
+            myGB.Dispose()
 
         End If
 
-        g.Dispose()
+        If pg Is Nothing Then g.Dispose()
     End Sub
 
     Private Sub LED_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        PaintScreen()
+        PaintScreen(e.Graphics)
     End Sub
 
     'Tinting colors

@@ -112,6 +112,7 @@ Public Class Motor
                     Dim myTempRect As New Rectangle(-CInt(Me.Height / 2), -CInt(Me.Width / 2), Me.Height, Me.Width)
                     g.DrawImage(img, myTempRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, imgAtt)
             End Select
+            imgAtt.Dispose()
 
         Else
             Dim mySB As New SolidBrush(Color.Black)
@@ -141,9 +142,9 @@ Public Class Motor
         tmrUpdate.Enabled = True
         If Me.DesignMode = True Then Exit Sub
         myLicense = New License()
-        ' The control must sit on a form at Load, because ParentForm is used here. Closing stops
-        ' the timer before the controls are disposed.
-        AddHandler Me.ParentForm.Closing, AddressOf myFrm_Closing
+        ' The control must sit on a form at Load, because ParentForm is used here. Closed stops
+        ' the timer before the controls are disposed; a cancelled close leaves it running.
+        AddHandler Me.ParentForm.Closed, AddressOf myFrm_Closing
 
     End Sub
 
@@ -221,7 +222,7 @@ Public Class Motor
         End Set
     End Property
 
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             tmrUpdate.Enabled = False
             ' A tick that is already running sees this flag and does not restart the timer.

@@ -137,8 +137,8 @@ Public Class PipeControl
             Return mSpeed
         End Get
         Set(ByVal Value As Integer)
-            ' Pixels per tick, not range-checked. The seeding loop in tmrUpdate_Tick only finishes
-            ' while Speed is above zero. The timer keeps its default 100 ms interval, so Speed 5
+            ' Pixels per tick, not range-checked. At zero or below, the seeding loop in
+            ' tmrUpdate_Tick is skipped. The timer keeps its default 100 ms interval, so Speed 5
             ' moves markers about 50 px a second.
             mSpeed = Value
         End Set
@@ -147,12 +147,13 @@ Public Class PipeControl
 
     Private Sub tmrUpdate_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrUpdate.Tick
 
-        ' Before Load nothing is drawn. A hidden control skips the frame, but the timer keeps
-        ' running because it is switched off only after these checks.
-        If Not bLoaded Then Exit Sub
+        ' Before Load nothing is drawn, nor at zero width or height, where no bitmap can be made.
+        ' A hidden control skips the frame, but the timer keeps running because it is switched
+        ' off only after these checks.
+        If Not bLoaded Or Width = 0 Or Height = 0 Then Exit Sub
         If Not Me.Visible Then Exit Sub
         ' The timer stays off while the frame is built and is switched back on at the end only
-        ' while bDisposed is False. This is how a closing form stops the animation for good.
+        ' while bDisposed is False. This is how a closed form stops the animation for good.
         tmrUpdate.Enabled = False
         Dim bDone As Boolean
         ' Frames are composed on an off-screen bitmap and copied to the screen in one DrawImage,
@@ -257,9 +258,9 @@ Public Class PipeControl
                         ' without drawing, and a new one is added each time the newest has come
                         ' half a thickness in. The loop stops once the oldest marker has left the
                         ' far end. Speed must be above zero: at zero or below, the oldest marker
-                        ' never reaches the far end, bDone stays False and this loop does not
-                        ' return.
-                        Do Until bDone
+                        ' never reaches the far end, so the loop is skipped and only the first
+                        ' marker stands at the entry edge until Speed is above zero again.
+                        Do Until bDone Or mSpeed <= 0
                             myPipe = myColl.Item(myColl.Count)
                             If mDir = 0 Then
                                 ' A new marker is added half a thickness outside the entry edge
@@ -552,6 +553,9 @@ Public Class PipeControl
                         End If
                     End If
                 End If
+                brush1.Dispose()
+                brush2.Dispose()
+                brush3.Dispose()
             Catch
             End Try
         Else
@@ -561,6 +565,8 @@ Public Class PipeControl
             Dim brush2 As New SolidBrush(Color.Red)
             grpDraw.FillRectangle(brush1, New RectangleF(0, 0, Me.Width, Me.Height))
             grpDraw.DrawString("DEMO EXPIRED", Me.Font, brush2, 0, 0)
+            brush1.Dispose()
+            brush2.Dispose()
 
         End If
         Try
@@ -570,6 +576,7 @@ Public Class PipeControl
             myPoint.Dispose()
         Catch
         End Try
+        bmpDraw.Dispose()
         ' Keeps the marker key counter bounded. Keys only have to be unique among the markers
         ' currently in myColl, since Collection.Add raises on a duplicate key.
         If lkey > 10000 Then lkey = 0
@@ -590,13 +597,13 @@ Public Class PipeControl
     ''' <summary>
     ''' bLoaded is set before the DesignMode exit, so the pipe is also drawn in the designer.
     ''' Outside the designer ParentForm is used without a check, so the control must be on a form
-    ''' when it loads. The Closing hook is what stops the timer.
+    ''' when it loads. The Closed hook is what stops the timer.
     ''' </summary>
     Private Sub PipeControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         bLoaded = True
         If DesignMode Then Exit Sub
         myLicense = New License
-        AddHandler ParentForm.Closing, AddressOf myFrm_Closing
+        AddHandler ParentForm.Closed, AddressOf myFrm_Closing
     End Sub
 
     ''' <summary>
@@ -1188,9 +1195,10 @@ Public Class PipeControl
 
     ''' <summary>
     ''' Both steps are needed: the timer is switched off, and bDisposed stops the tick from
-    ''' switching it back on at its end.
+    ''' switching it back on at its end. It runs once the form has closed, so a cancelled close
+    ''' leaves the animation running.
     ''' </summary>
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             tmrUpdate.Enabled = False
             bDisposed = True

@@ -93,12 +93,13 @@ Public Class PipeJoint
     End Property
 
     ''' <summary>
-    ''' Draws straight onto the control through CreateGraphics, not through the Paint event's
-    ''' Graphics, so it can be called from setters and events. Any exception, such as a style that
+    ''' Paint passes its own Graphics, the buffer that reaches the screen. Setters and events draw
+    ''' straight onto the control through CreateGraphics. Any exception, such as a style that
     ''' selects no image, is swallowed, so drawing never raises.
     ''' </summary>
-    Private Sub PaintBackground()
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         Dim objImage As Image
+        Dim gDraw As Graphics = Nothing
         Try
             Select Case mStyle
                 Case PipeJointStyles.Tight
@@ -108,7 +109,8 @@ Public Class PipeJoint
                 Case PipeJointStyles.Large
                     objImage = PictureBox2.Image
             End Select
-            With Me.CreateGraphics
+            gDraw = If(pg, Me.CreateGraphics)
+            With gDraw
                 If Not bExpired Then
                     ' Moves the origin to the centre so the rotation below turns the image about
                     ' the control's middle; mAngle is read as degrees.
@@ -129,17 +131,22 @@ Public Class PipeJoint
                             Dim Rect As Rectangle = New Rectangle(0 - CInt(Me.Height / 2) - 1, 0 - CInt(Me.Width / 2) - 1, Me.Height + 2, Me.Width + 1)
                             .DrawImage(objImage, Rect, 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel, Attr)
                     End Select
+                    Attr.Dispose()
                 Else
                     ' Once expired, the elbow image is replaced by a black box with red text.
                     Dim brshBackground As New SolidBrush(Color.Black)
                     Dim brshForeground As New SolidBrush(Color.Red)
                     .FillRectangle(brshBackground, New RectangleF(0, 0, Me.Width, Me.Height))
                     .DrawString("DEMO EXPIRED", Me.Font, brshForeground, 0, 0)
+                    brshBackground.Dispose()
+                    brshForeground.Dispose()
                 End If
-                ' Releases the Graphics made by CreateGraphics; it is not reused.
-                .Dispose()
             End With
         Catch
+        Finally
+            ' Releases the Graphics made by CreateGraphics, even after a failed draw; Paint's own
+            ' stays with Paint.
+            If pg Is Nothing And gDraw IsNot Nothing Then gDraw.Dispose()
         End Try
     End Sub
 
@@ -167,7 +174,7 @@ Public Class PipeJoint
     End Function
 
     Private Sub PipeJoint_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        Me.PaintBackground()
+        Me.PaintBackground(e.Graphics)
     End Sub
 
     Private Sub PipeJoint_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize

@@ -84,13 +84,14 @@ Public Class PipeSplit
         PaintBackground()
     End Sub
     ''' <summary>
-    ''' Draws straight onto the control through CreateGraphics. It is called from Paint, Resize and
-    ''' the property setters. Before Load nothing is drawn, so properties set while the host form is
-    ''' still being built do not paint.
+    ''' Paint passes its own Graphics, the buffer that reaches the screen. Resize and the property
+    ''' setters draw straight onto the control through CreateGraphics. Before Load nothing is drawn,
+    ''' so properties set while the host form is still being built do not paint.
     ''' </summary>
-    Private Sub PaintBackground()
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         If Not bLoaded Then Exit Sub
         Dim uImage As Image
+        Dim g2 As Graphics = Nothing
 
         Try
             ' The integer value of the style picks the image: 0 uses PictureBox1 through 3 for
@@ -107,7 +108,7 @@ Public Class PipeSplit
                     uImage = PictureBox4.Image
             End Select
 
-            Dim g2 As Graphics = Me.CreateGraphics
+            g2 = If(pg, Me.CreateGraphics)
 
             If Not bExpired Then
                 ' Moving the origin to the centre before rotating turns the image about its
@@ -133,6 +134,7 @@ Public Class PipeSplit
                         Dim pcR As New Rectangle(-Me.Height / 2 - 2, -Me.Width / 2 - 1, Me.Height + 2, Me.Width + 1)
                         g2.DrawImage(uImage, pcR, 0, 0, uImage.Width, uImage.Height, GraphicsUnit.Pixel, ia)
                 End Select
+                ia.Dispose()
             Else
                 ' bExpired is never cleared, so once set, this notice replaces the image on every
                 ' paint.
@@ -140,14 +142,18 @@ Public Class PipeSplit
                 Dim tBrush As New SolidBrush(Color.Red)
                 g2.FillRectangle(bSolid, New RectangleF(0, 0, Me.Width, Me.Height))
                 g2.DrawString("DEMO EXPIRED", Me.Font, tBrush, 0, 0)
+                bSolid.Dispose()
+                tBrush.Dispose()
             End If
-            g2.Dispose()
         Catch
+        Finally
+            ' Paint's own Graphics stays with Paint.
+            If pg Is Nothing And g2 IsNot Nothing Then g2.Dispose()
         End Try
     End Sub
 
     Private Sub PipeSplit_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
     ''' <summary>
     ''' The last matrix row adds a constant to each channel, so mid-grey 128 is neutral. Example:
@@ -642,7 +648,7 @@ Public Class PipeSplit
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height / 2)
-                                        cNum5 = 2
+                                        cNum5 = 3
                                     End If
                                 End If
                             Case PipeSplitAngles.Angle90

@@ -5,10 +5,10 @@ Partial Class Pump
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso components IsNot Nothing Then
+        If disposing Then
             bDisposed = True
             myTimer.Enabled = False
-            components.Dispose()
+            If components IsNot Nothing Then components.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

@@ -185,15 +185,16 @@ Public Property Invert() As Boolean
         End Get
         Set(ByVal Value As PumpAngles)
             mAngle = CType(Value, Integer)
-            PaintBackground()
+            ' Style's setter applies the shape rules along the new axis and repaints.
+            Style = mStyle
         End Set
     End Property
 #End Region
 
-    Private Sub PaintBackground()
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         ' Property setters can run before Load, for instance from InitializeComponent in a form.
         ' Until bLoaded is set, drawing does nothing, and the first Paint after Load draws the
-        ' control.
+        ' control on its own Graphics, the buffer that reaches the screen.
         If Not bLoaded Then
             Exit Sub
         End If
@@ -207,7 +208,7 @@ Public Property Invert() As Boolean
             End Select
             Dim buffer As New Bitmap(Me.Width, Me.Height)
             Dim bufferGraphics As Graphics = Graphics.FromImage(buffer)
-            Dim g As Graphics = Me.CreateGraphics
+            Dim g As Graphics = If(pg, Me.CreateGraphics)
 
             If Not bExpired Then
 
@@ -321,7 +322,9 @@ Public Property Invert() As Boolean
                 bufferGraphics.Dispose()
 
                 g.DrawImage(buffer, 0, 0, Me.Width, Me.Height)
-                g.Dispose()
+                If pg Is Nothing Then g.Dispose()
+                a.Dispose()
+                If bg IsNot PictureBox2.Image Then bg.Dispose()
             Else
                 Dim b As New SolidBrush(Color.Black)
                 Dim red As New SolidBrush(Color.Red)
@@ -329,8 +332,11 @@ Public Property Invert() As Boolean
                 bufferGraphics.DrawString("DEMO EXPIRED", Me.Font, red, 0, 0)
                 bufferGraphics.Dispose()
                 g.DrawImage(buffer, 0, 0, Me.Width, Me.Height)
-                g.Dispose()
+                If pg Is Nothing Then g.Dispose()
+                b.Dispose()
+                red.Dispose()
             End If
+            buffer.Dispose()
         Catch ex As Exception
 
         End Try
@@ -445,7 +451,7 @@ Public Property Invert() As Boolean
         Return New ColorMatrix(colorMatrixElements)
     End Function
     Private Sub Pump_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
     Private Sub Pump_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
 
@@ -472,7 +478,7 @@ Public Property Invert() As Boolean
     End Sub
     Private Sub Pump_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' bLoaded is set before the design-mode exit so that the designer still draws the pump. In
-        ' design mode no License is made and no Closing handler is attached.
+        ' design mode no License is made and no Closed handler is attached.
         bLoaded = True
         ' The interval is set here, but the timer runs only once Active is set.
         myTimer.Interval = 125
@@ -480,9 +486,9 @@ Public Property Invert() As Boolean
 
         myLicense = New License
 
-        ' When the form closes, the timer stops before the control is disposed, so no tick can
-        ' turn it back on.
-        AddHandler Me.ParentForm.Closing, AddressOf myFrm_Closing
+        ' When the form has closed, the timer stops before the control is disposed, so no tick
+        ' can turn it back on. A cancelled close leaves the pump running.
+        AddHandler Me.ParentForm.Closed, AddressOf myFrm_Closing
     End Sub
     Private Sub myTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles myTimer.Tick
         ' A hidden control returns here with the timer still running, so the rotor picks up again
@@ -494,7 +500,7 @@ Public Property Invert() As Boolean
             myTimer.Enabled = False
             ' At 45 degrees every 125 ms the rotor steps eight times per turn, which is one full
             ' turn per second.
-            LastAngle += 45
+            LastAngle = (LastAngle + 45) Mod 360
             PaintBackground()
         Catch
 
@@ -524,7 +530,7 @@ Public Property Invert() As Boolean
             PaintBackground()
         End If
     End Sub
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             myTimer.Enabled = False
             bDisposed = True

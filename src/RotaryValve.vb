@@ -97,11 +97,12 @@ Public Class RotaryValve
         End Set
     End Property
     ''' <summary>
-    ''' Draws the valve body off-screen, then copies it to the control in one step. Does nothing
-    ''' until Load has set bLoaded.
+    ''' Draws the valve body off-screen, then copies it to the control in one step: to Paint's own
+    ''' Graphics, the buffer that reaches the screen, when it is given. Does nothing until Load has
+    ''' set bLoaded, nor at zero width or height, where no bitmap can be made.
     ''' </summary>
-    Private Sub PaintBackground()
-        If Not bLoaded Then Exit Sub
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
+        If Not bLoaded Or Me.Width = 0 Or Me.Height = 0 Then Exit Sub
         Dim img As Image
         img = Me.PictureBox1.Image
         Dim bmp As Bitmap
@@ -111,7 +112,7 @@ Public Class RotaryValve
         Dim g As Graphics
         g = Graphics.FromImage(bmp)
         Dim f As Graphics
-        f = Me.CreateGraphics
+        f = If(pg, Me.CreateGraphics)
         If Not bExpired Then
             g.TranslateTransform(Me.Width / 2, Me.Height / 2)
 
@@ -164,24 +165,28 @@ Public Class RotaryValve
 
             g.Dispose()
             f.DrawImage(bmp, 0, 0, Me.Width, Me.Height)
-            f.Dispose()
+            If pg Is Nothing Then f.Dispose()
+            myAttributes.Dispose()
             ' The rotor goes on after the body, or the body would cover it.
-            DrawRotor()
+            DrawRotor(pg)
         Else
             Dim myBrush As Brush = New SolidBrush(Color.Black)
             Dim myBrush2 As Brush = New SolidBrush(Color.Red)
             g.FillRectangle(myBrush, New RectangleF(0, 0, Me.Width, Me.Height))
             g.DrawString("DEMO EXPIRED", Me.Font, myBrush2, 0, 0)
             f.DrawImage(bmp, 0, 0, Me.Width, Me.Height)
-            f.Dispose()
+            If pg Is Nothing Then f.Dispose()
+            myBrush.Dispose()
+            myBrush2.Dispose()
         End If
         g.Dispose()
+        bmp.Dispose()
     End Sub
     ''' <summary>
     ''' The rotor is a square half the smaller side, e.g. 80x84 gives 40x40, turned by LastAngle. At
     ''' 0 it sits in the lower half, at 180 the upper, at 90 the left, at 270 the right.
     ''' </summary>
-    Private Sub DrawRotor()
+    Private Sub DrawRotor(Optional ByVal pg As Graphics = Nothing)
         Dim myAttributes As New ImageAttributes
         Dim img As Image
         Dim bmp As Bitmap
@@ -202,7 +207,7 @@ Public Class RotaryValve
         g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel)
         g.Dispose()
         img = bmp
-        g = Me.CreateGraphics
+        g = If(pg, Me.CreateGraphics)
         Select Case mAngle
             Case 0
                 Dim aRect As New Rectangle(CInt(Me.Width / 2 - fWidth / 2 / 2), CInt(Me.Height / 2), CInt(fWidth / 2), CInt(fWidth / 2))
@@ -221,7 +226,9 @@ Public Class RotaryValve
         Dim fColor As Color = Me.lInnerColor
         myAttributes.SetColorMatrix(Translate(fColor.R, fColor.G, fColor.B))
         g.DrawImage(img, rect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
-        g.Dispose()
+        If pg Is Nothing Then g.Dispose()
+        bmp.Dispose()
+        myAttributes.Dispose()
     End Sub
 
     ''' <summary>
@@ -249,7 +256,7 @@ Public Class RotaryValve
     End Function
 
     Private Sub Valve_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
     Private Sub Valve_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         PaintBackground()
@@ -264,7 +271,7 @@ Public Class RotaryValve
         ' The licence is created and the form hooked only at run time, so myLicense stays Nothing
         ' in the designer.
         myLicense = New License
-        AddHandler Me.ParentForm.Closing, AddressOf Me.myFrm_Closing
+        AddHandler Me.ParentForm.Closed, AddressOf Me.myFrm_Closing
     End Sub
     ''' <summary>
     ''' 125 ms and 30 degrees per tick make one full turn in 12 ticks, 1.5 seconds.
@@ -274,7 +281,7 @@ Public Class RotaryValve
         Try
             ' Off while drawing, so a slow draw cannot overlap the next tick.
             myTimer.Enabled = False
-            LastAngle += 30
+            LastAngle = (LastAngle + 30) Mod 360
             If Not bExpired Then DrawRotor()
         Catch
         Finally
@@ -363,10 +370,10 @@ Public Class RotaryValve
     End Property
 
     ''' <summary>
-    ''' Stops the timer and sets bDisposed before the form is torn down, so no tick draws on a
-    ''' closing form.
+    ''' Stops the timer and sets bDisposed once the form has closed, before it is torn down, so no
+    ''' tick draws on a closed form; a cancelled close leaves the valve running.
     ''' </summary>
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             myTimer.Enabled = False
             bDisposed = True

@@ -247,7 +247,11 @@ Public Class Slider
         SigDigits = inVal.ToString("F" & CStr(i))
     End Function
 
-    Private Sub PaintBackground()
+    ''' <summary>
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; the other callers draw
+    ''' through CreateGraphics.
+    ''' </summary>
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         ' Property setters can run from InitializeComponent or the designer before Load. Painting
         ' is skipped until then.
         If Not bLoaded Then Exit Sub
@@ -258,7 +262,7 @@ Public Class Slider
         myWidth = Me.Width / 2
         myHeight = Me.Height
 
-        Dim ge As Graphics = Me.CreateGraphics
+        Dim ge As Graphics = If(pg, Me.CreateGraphics)
         Dim iVStep As Double, bText As SolidBrush, bLine As Pen, i As Integer
 
         Dim bSlider As SolidBrush, rectSlider As Rectangle
@@ -287,25 +291,34 @@ Public Class Slider
                 g.DrawLine(bLine, myWidth - 5, CSng((iVStep * i) + (mSliderHeight / 2)), myWidth, CSng((iVStep * i) + (mSliderHeight / 2)))
             Next i
 
-            rectSlider = New Rectangle(mX, mY, mX + mW, mX + mSliderHeight)
+            ' The thumb's top edge follows the value, as in the Value setter, so it also moves
+            ' when Min, Max, SliderHeight or the height change.
+            If mMax <> mMin Then mY = Me.Height - (mSliderHeight * 2) - ((iVal - mMin) / (mMax - mMin)) * (Me.Height - (mSliderHeight * 3))
+            rectSlider = New Rectangle(mX, mY, mW, mSliderHeight)
             bSlider = New SolidBrush(mSliderColor)
             g.FillRectangle(bSlider, rectSlider)
             g.DrawRectangle(bLine, rectSlider)
+            bText.Dispose()
+            bLine.Dispose()
+            bSlider.Dispose()
 
         Else
             Dim bBlack As New SolidBrush(Color.Black), bRed As New SolidBrush(Color.Red)
 
             g.FillRectangle(bBlack, New RectangleF(0, 0, Me.Width, Me.Height))
             g.DrawString("DEMO EXPIRED", Me.Font, bRed, 0, 0)
+            bBlack.Dispose()
+            bRed.Dispose()
         End If
 
         g.Dispose()
         ge.DrawImage(b, 0, 0, Me.Width, Me.Height)
-        ge.Dispose()
+        If pg Is Nothing Then ge.Dispose()
+        b.Dispose()
     End Sub
 
     Private Sub Slider_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
 
     Private Sub myLicense_LicenseExpired(ByVal lType As String) Handles myLicense.LicenseExpired

@@ -235,9 +235,14 @@ Public Class Tank
         End Set
     End Property
 
-    Private Sub PaintBackground()
-        ' Load sets bLoaded, so property setters run during InitializeComponent draw nothing.
-        If Not bLoaded Then Exit Sub
+    ''' <summary>
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
+    ''' CreateGraphics.
+    ''' </summary>
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
+        ' Load sets bLoaded, so property setters run during InitializeComponent draw nothing. At
+        ' zero width or height no bitmap can be made.
+        If Not bLoaded Or Me.Width = 0 Or Me.Height = 0 Then Exit Sub
         Dim src As Rectangle
         Dim iA As New Imaging.ImageAttributes
         Dim mBmp As Bitmap
@@ -260,7 +265,7 @@ Public Class Tank
         ' call.
         mBmp = New Bitmap(Me.Width, Me.Height)
         mGDI = Graphics.FromImage(mBmp)
-        Dim g As Graphics = Me.CreateGraphics
+        Dim g As Graphics = If(pg, Me.CreateGraphics)
 
         If Not bExpired = True Then
             ' The origin is moved to the centre, and src is centred on it. This puts the picture
@@ -272,8 +277,8 @@ Public Class Tank
             mGDI.Dispose()
             g.DrawImage(mBmp, 0, 0, Me.Width, Me.Height)
 
-            g.Dispose()
-            DrawGraph()
+            If pg Is Nothing Then g.Dispose()
+            DrawGraph(pg)
         Else
             mGDI = Graphics.FromImage(mBmp)
             Dim mBrush As New SolidBrush(Color.Black)
@@ -282,17 +287,21 @@ Public Class Tank
             mGDI.DrawString("DEMO EXPIRED", Me.Font, mBrushExpired, 0, 0)
             mGDI.Dispose()
             g.DrawImage(mBmp, 0, 0, Me.Width, Me.Height)
+            mBrush.Dispose()
+            mBrushExpired.Dispose()
 
-            g.Dispose()
+            If pg Is Nothing Then g.Dispose()
         End If
+        mBmp.Dispose()
+        iA.Dispose()
     End Sub
 
     ''' <summary>
     ''' Draws the fill bar over the tank picture already on screen, so it must run after the picture
-    ''' is copied.
+    ''' is copied, on Paint's Graphics when it is given.
     ''' </summary>
-    Private Sub DrawGraph()
-        Dim g As Graphics = Me.CreateGraphics
+    Private Sub DrawGraph(Optional ByVal pg As Graphics = Nothing)
+        Dim g As Graphics = If(pg, Me.CreateGraphics)
         ' These transforms put the origin at the bottom centre of the drawing area. Positive
         ' heights then grow upward and positive x runs left.
         g.TranslateTransform(myWidth / 2, myHeight / 2)
@@ -320,14 +329,19 @@ Public Class Tank
         ' The two halves meet at x = 0 with their gradients running in opposite directions.
         g.FillRectangle(mBr, New RectangleF((0 - myWidth) / 4, 0, myWidth / 4, mTotalH))
         g.FillRectangle(mBrLight, New RectangleF(0, 0, myWidth / 5, mTotalH))
-        g.Dispose()
+        If pg Is Nothing Then g.Dispose() Else g.ResetTransform()
         If bDisplayMinMax Then
-            ' A fresh Graphics without the rotation, so the labels are drawn upright.
-            g = Me.CreateGraphics
+            ' A fresh Graphics, or Paint's with its transform reset, so the labels are drawn
+            ' upright.
+            If pg Is Nothing Then g = Me.CreateGraphics
             g.DrawString(CStr(mMax), Me.Font, mBrText, (myWidth / 4 - (Me.Font.Size * Len(CStr(mMax)) - (Me.Font.Size / 2))), (myHeight - myHeight * 0.8) - (Me.Font.Size))
             g.DrawString(CStr(mMin), Me.Font, mBrText, (myWidth / 4 - (Me.Font.Size * Len(CStr(mMin)) - (Me.Font.Size / 2))), (myHeight) - Me.Font.Size * 1.5)
-            g.Dispose()
+            If pg Is Nothing Then g.Dispose()
         End If
+        mBr.Dispose()
+        mBrLight.Dispose()
+        mBrCtrCut.Dispose()
+        mBrText.Dispose()
 
     End Sub
 
@@ -370,7 +384,7 @@ Public Class Tank
     End Sub
 
     Private Sub Tank_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
 
     Private Sub Tank_FontChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FontChanged

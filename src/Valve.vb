@@ -106,13 +106,18 @@ Public Shadows Property OffColor() As Color
         End Set
     End Property
 
-    Private Sub PaintBackground()
-        ' Nothing is drawn until Load has set bLoaded.
-        If Not bLoaded Then Exit Sub
+    ''' <summary>
+    ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
+    ''' CreateGraphics.
+    ''' </summary>
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
+        ' Nothing is drawn until Load has set bLoaded, nor at zero width or height, where no
+        ' bitmap can be made.
+        If Not bLoaded Or Me.Width = 0 Or Me.Height = 0 Then Exit Sub
         Dim myImage As Image = PictureBox1.Image
         Dim newBitmap As New Bitmap(Me.Width, Me.Height)
         Dim x As Graphics = Graphics.FromImage(newBitmap)
-        Dim g1 As Graphics = Me.CreateGraphics
+        Dim g1 As Graphics = If(pg, Me.CreateGraphics)
         Dim rFill As Rectangle
         Dim c As Color
         If Not bExpired Then
@@ -167,6 +172,7 @@ Public Shadows Property OffColor() As Color
                     Dim rDest As New Rectangle(0 - CInt(Me.Height / 2), 0 - CInt(Me.Width / 2), Me.Height, Me.Width)
                     x.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
             End Select
+            imgAttrib.Dispose()
 
         Else
 
@@ -177,16 +183,17 @@ Public Shadows Property OffColor() As Color
             x.FillRectangle(b1, New RectangleF(0, 0, Me.Width, Me.Height))
 
             x.DrawString("DEMO EXPIRED", Me.Font, b2, 0, 0)
-
+            b1.Dispose()
+            b2.Dispose()
 
         End If
 
         ' The bitmap is copied to the screen in one call so the two passes never show half-drawn.
         x.Dispose()
         g1.DrawImage(newBitmap, 0, 0, Me.Width, Me.Height)
+        newBitmap.Dispose()
 
-
-        g1.Dispose()
+        If pg Is Nothing Then g1.Dispose()
 
     End Sub
 
@@ -209,7 +216,7 @@ Public Shadows Property OffColor() As Color
     End Function
 
     Private Sub Valve_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
 
     Private Sub Valve_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize

@@ -158,8 +158,9 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
 
     ''' <summary>
     ''' Also called from every property setter, so changes show at once without waiting for a Paint.
+    ''' Paint passes its own Graphics, the buffer that reaches the screen.
     ''' </summary>
-    Private Sub PaintBackground()
+    Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         Dim bm As Bitmap
         Dim bmGr As Graphics
         Dim bmGrImg As Graphics
@@ -186,7 +187,7 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
 
             bm = New Bitmap(Me.Width, Me.Height)
             bmGr = Graphics.FromImage(bm)
-            bmGrImg = Me.CreateGraphics()
+            bmGrImg = If(pg, Me.CreateGraphics())
 
             If bExpired = False Then
                 ' Each channel is halved, and the three-argument FromArgb makes the result opaque.
@@ -245,10 +246,14 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
                         aRect = New Rectangle((-Me.Width / 2) + 1, (lv * c), (myWidth) - 1, (lv * (c + 1)))
                         aPen = New Pen(Color.Black, 2)
                         bmGr.DrawRectangle(aPen, aRect)
+                        aPen.Dispose()
                     Next
                 Else
                     bmGr.FillRectangle(brush2, New RectangleF(-Me.Width / 2, 0, myWidth, useHeight))
                 End If
+                brush.Dispose()
+                brush2.Dispose()
+                solidBrush.Dispose()
             Else
                 ' Once expired, the bar is replaced by black with red text.
                 blackBrush = New SolidBrush(Color.Black)
@@ -256,12 +261,17 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
 
                 bmGr.FillRectangle(blackBrush, New RectangleF(0, 0, Me.Width, Me.Height))
                 bmGr.DrawString("DEMO EXPIRED", Me.Font, redBrush, 0, 0)
+                blackBrush.Dispose()
+                redBrush.Dispose()
             End If
             bmGr.Dispose()
             bmGrImg.DrawImage(bm, 0, 0, Me.Width, Me.Height)
-            bmGrImg.Dispose()
         Catch
 
+        Finally
+            ' The bitmap and a Graphics made here are released even after a failed draw.
+            If bm IsNot Nothing Then bm.Dispose()
+            If pg Is Nothing And bmGrImg IsNot Nothing Then bmGrImg.Dispose()
         End Try
     End Sub
 
@@ -279,7 +289,7 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
     ''' Every Paint redraws the whole bar.
     ''' </summary>
     Private Sub Bar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintBackground()
+        PaintBackground(e.Graphics)
     End Sub
 
     ''' <summary>

@@ -20,6 +20,9 @@ Public Class MachineTests
         End Using
         CType(Part(v, "PictureBox2"), PictureBox).Image = rotor
         Using f As Form = Show(v)
+            ' A cancelled close leaves the valve running.
+            AddHandler f.Closing, Sub(sender As Object, e As ComponentModel.CancelEventArgs) e.Cancel = True
+            f.Close()
             v.Active = True
             AssertColor(Color.SlateGray, Pixel(v, 10, 35))
             ' The rotor sits in the lower half at Angle 0: (20, 42) to (60, 82).
@@ -63,15 +66,19 @@ Public Class MachineTests
             p.Style = PumpStyles.DoubleConnector
             Assert.Equal(New Size(120, 60), p.Size)
             p.Angle = PumpAngles.Angle90
+            Assert.Equal(New Size(30, 60), p.Size)
             p.Height = 100
             Assert.Equal(New Size(50, 100), p.Size)
         End Using
     End Sub
 
+    ''' <summary>A close that another handler cancels leaves the form, and the pump on it, running.</summary>
     <Fact>
     Sub PumpRotorTurnsWhileActive()
         Dim p As New Pump With {.RotorColor = Color.Lime}
         Using f As Form = Show(p)
+            AddHandler f.Closing, Sub(sender As Object, e As ComponentModel.CancelEventArgs) e.Cancel = True
+            f.Close()
             p.Active = True
             ' At 45 degrees the rotor's corner at (25, 31) shows the body beneath it.
             Dim seen As List(Of Color) = Watch(p, 25, 31, 6)

@@ -96,6 +96,21 @@ Public Class PipeTests
     End Sub
 
     ''' <summary>
+    ''' Speed 0 pauses the flow. The first animated tick, which seeds the markers, runs on a worker
+    ''' here, so a seeding loop that never ends fails the test instead of hanging it.
+    ''' </summary>
+    <Fact>
+    Sub PipeAnimatedAtSpeedZeroReturnsFromItsTick()
+        Dim p As New PipeControl With {.Speed = 0}
+        Using f As Form = Show(p)
+            p.Animate = True
+            Dim tick As New Threading.Thread(Sub() GetType(PipeControl).GetMethod("tmrUpdate_Tick", Hidden).Invoke(p, New Object() {Nothing, EventArgs.Empty})) With {.IsBackground = True}
+            tick.Start()
+            Assert.True(tick.Join(5000), "the tick at Speed 0 did not return")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Designer code sets Location before Controls.Add. The diverter's snap routine must then return
     ''' quietly, as its siblings do, or the failure reaches the MsgBox in LocationChanged.
     ''' </summary>

@@ -44,6 +44,22 @@ Public Class SliderTests
         End Using
     End Sub
 
+    ''' <summary>The thumb, 10 px high, stands at the value also when Min or Max change.</summary>
+    <Fact>
+    Sub ThumbFollowsTheValueWhenTheRangeChanges()
+        Dim s As New Slider
+        Using f As Form = Show(s)
+            s.Min = 0
+            ' Min lands at y 128.
+            AssertColor(Color.Lime, Pixel(s, 10, 133))
+            s.Value = 50
+            s.Max = 200
+            ' 128 - 118 * 50 / 200 = 98.5, drawn from y 98.
+            AssertColor(Color.Lime, Pixel(s, 10, 103))
+            Assert.False(Near(Color.Lime, Pixel(s, 10, 74)))
+        End Using
+    End Sub
+
     <Fact>
     Sub ValueIsClampedToMinMax()
         Dim s As New Slider With {.Min = 10, .Max = 20}
