@@ -144,7 +144,7 @@ Public Class Motor
         myLicense = New License()
         ' The control must sit on a form at Load, because ParentForm is used here. Closed stops
         ' the timer before the controls are disposed; a cancelled close leaves it running.
-        AddHandler Me.ParentForm.Closed, AddressOf myFrm_Closing
+        AddHandler Me.ParentForm.Closed, AddressOf ParentForm_Closed
 
     End Sub
 
@@ -222,7 +222,7 @@ Public Class Motor
         End Set
     End Property
 
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ParentForm_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             tmrUpdate.Enabled = False
             ' A tick that is already running sees this flag and does not restart the timer.

@@ -603,7 +603,7 @@ Public Class PipeControl
         bLoaded = True
         If DesignMode Then Exit Sub
         myLicense = New License
-        AddHandler ParentForm.Closed, AddressOf myFrm_Closing
+        AddHandler ParentForm.Closed, AddressOf ParentForm_Closed
     End Sub
 
     ''' <summary>
@@ -1198,7 +1198,7 @@ Public Class PipeControl
     ''' switching it back on at its end. It runs once the form has closed, so a cancelled close
     ''' leaves the animation running.
     ''' </summary>
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ParentForm_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             tmrUpdate.Enabled = False
             bDisposed = True

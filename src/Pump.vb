@@ -488,7 +488,7 @@ Public Property Invert() As Boolean
 
         ' When the form has closed, the timer stops before the control is disposed, so no tick
         ' can turn it back on. A cancelled close leaves the pump running.
-        AddHandler Me.ParentForm.Closed, AddressOf myFrm_Closing
+        AddHandler Me.ParentForm.Closed, AddressOf ParentForm_Closed
     End Sub
     Private Sub myTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles myTimer.Tick
         ' A hidden control returns here with the timer still running, so the rotor picks up again
@@ -530,7 +530,7 @@ Public Property Invert() As Boolean
             PaintBackground()
         End If
     End Sub
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ParentForm_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             myTimer.Enabled = False
             bDisposed = True

@@ -255,14 +255,14 @@ Public Class RotaryValve
         Translate = New ColorMatrix(m_ColorMatrixElements)
     End Function
 
-    Private Sub Valve_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub RotaryValve_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         PaintBackground(e.Graphics)
     End Sub
-    Private Sub Valve_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+    Private Sub RotaryValve_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         PaintBackground()
     End Sub
 
-    Private Sub Valve_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub RotaryValve_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         bLoaded = True
         ' Set before the design-mode exit, so the designer gets the same rate.
         myTimer.Interval = 125
@@ -271,7 +271,7 @@ Public Class RotaryValve
         ' The licence is created and the form hooked only at run time, so myLicense stays Nothing
         ' in the designer.
         myLicense = New License
-        AddHandler Me.ParentForm.Closed, AddressOf Me.myFrm_Closing
+        AddHandler Me.ParentForm.Closed, AddressOf Me.ParentForm_Closed
     End Sub
     ''' <summary>
     ''' 125 ms and 30 degrees per tick make one full turn in 12 ticks, 1.5 seconds.
@@ -373,7 +373,7 @@ Public Class RotaryValve
     ''' Stops the timer and sets bDisposed once the form has closed, before it is torn down, so no
     ''' tick draws on a closed form; a cancelled close leaves the valve running.
     ''' </summary>
-    Private Sub myFrm_Closing(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ParentForm_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             myTimer.Enabled = False
             bDisposed = True

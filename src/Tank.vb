@@ -391,7 +391,7 @@ Public Class Tank
         PaintBackground()
     End Sub
 
-    Private Sub Gauge_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+    Private Sub Tank_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         ' In the designer myLicense is never created, so Dispose would throw a
         ' NullReferenceException here.
         Try
