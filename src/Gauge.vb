@@ -27,7 +27,7 @@ Public Class Gauge
     Private myHeight As Long = Me.Height
     Private myWidth As Long = Me.Width
     Private mSD As Integer = 0
-    Private oColor As System.Drawing.Color = System.Drawing.Color.White
+    Private gBackColor As System.Drawing.Color = System.Drawing.Color.White
     Private gColor1 As System.Drawing.Color = System.Drawing.Color.Green
     Private gColor2 As System.Drawing.Color = System.Drawing.Color.Yellow
     Private gColor3 As System.Drawing.Color = System.Drawing.Color.Red
@@ -130,11 +130,11 @@ Public Class Gauge
     End Property
     <System.ComponentModel.Category("Appearance"), System.ComponentModel.Browsable(True), System.ComponentModel.Description("Backcolor of the gauge")> Public Property GaugeBackColor() As System.Drawing.Color
         Get
-            Return oColor
+            Return gBackColor
         End Get
         Set(ByVal Value As System.Drawing.Color)
 
-            oColor = Value
+            gBackColor = Value
 
             PaintScreen()
 
@@ -231,7 +231,7 @@ Public Class Gauge
     ''' Paint passes its own Graphics, the buffer that reaches the screen; setters draw through
     ''' CreateGraphics.
     ''' </summary>
-    Private Sub PaintScreen(Optional ByVal bNo As Boolean = False, Optional ByVal pg As Graphics = Nothing)
+    Private Sub PaintScreen(Optional ByVal pg As Graphics = Nothing)
         ' Setters that run before Load only store their value. The first Paint after Load draws
         ' it.
         If Not bLoaded Then Exit Sub
@@ -241,18 +241,18 @@ Public Class Gauge
         Dim bmp As Bitmap = New Bitmap(Me.Width, Me.Height)
         Dim g As Graphics = Graphics.FromImage(bmp)
 
-        Dim iangleplus As Integer = 0
+        Dim sweepOverrun As Integer = 0
 
         Dim i As Integer
         Dim ang1, ang2 As Integer
         Dim gg As Graphics
         gg = If(pg, Me.CreateGraphics)
-        Dim mypen1, mypen2, mypen3, OKpen, bigpen, littlepen As System.Drawing.Pen
+        Dim mypen1, mypen2, mypen3, darkPen1, darkPen2, darkPen3 As System.Drawing.Pen
         Dim rect1 As Rectangle
-        Dim oKcolor1, oKcolor2, oKcolor3 As Color, bw As Integer
+        Dim darkColor1, darkColor2, darkColor3 As Color, bw As Integer
         Dim aBrush, bBrush, cBrush, daBrush As System.Drawing.Brush
-        Dim whitep As System.Drawing.Pen
-        Dim rr, angle3 As Integer
+        Dim blackPen As System.Drawing.Pen
+        Dim hubSize, needleAngle As Integer
         Dim ps(2) As PointF
 
         If Not bExpired Then
@@ -261,65 +261,64 @@ Public Class Gauge
             ' For 90 and 180 dials the arcs start 3 degrees early and sweep 6 more, so they
             ' overrun each end by 3 degrees. For example, a 180 dial draws from -183 with a sweep
             ' of 186. 270 and 360 dials start at -180.
-            If mAngle < 270 Then
+            If mAngle < GaugeAngles.Angle270 Then
                 mStartAngle = -183
-                iangleplus = 6
+                sweepOverrun = 6
             Else
                 mStartAngle = -180
             End If
             mypen1 = New Pen(gColor1, mWidth - (mWidth / 2))
-            mypen3 = New Pen(gColor2, mWidth - (mWidth / 2))
-            mypen2 = New Pen(gColor3, mWidth - (mWidth / 2))
+            mypen2 = New Pen(gColor2, mWidth - (mWidth / 2))
+            mypen3 = New Pen(gColor3, mWidth - (mWidth / 2))
 
             '**********************************************************************
-            oKcolor1 = Color.FromArgb(gColor1.R * 0.7, gColor1.G * 0.7, gColor1.B * 0.7)
-            oKcolor2 = Color.FromArgb(gColor2.R * 0.7, gColor2.G * 0.7, gColor2.B * 0.7)
-            oKcolor3 = Color.FromArgb(gColor3.R * 0.7, gColor3.G * 0.7, gColor3.B * 0.7)
+            darkColor1 = Color.FromArgb(gColor1.R * 0.7, gColor1.G * 0.7, gColor1.B * 0.7)
+            darkColor2 = Color.FromArgb(gColor2.R * 0.7, gColor2.G * 0.7, gColor2.B * 0.7)
+            darkColor3 = Color.FromArgb(gColor3.R * 0.7, gColor3.G * 0.7, gColor3.B * 0.7)
 
-            OKpen = New Pen(oKcolor1, mWidth)
-            bigpen = New Pen(oKcolor2, mWidth)
-            littlepen = New Pen(oKcolor3, mWidth)
+            darkPen1 = New Pen(darkColor1, mWidth)
+            darkPen2 = New Pen(darkColor2, mWidth)
+            darkPen3 = New Pen(darkColor3, mWidth)
 
-            whitep = New Pen(Color.Black, mWidth + 2)
+            blackPen = New Pen(Color.Black, mWidth + 2)
 
             '**********************************************************************
             rect1 = New Rectangle(0, 0, Me.Width - (mWidth / 2), Me.Height - (mWidth / 2))
             g.SetClip(rect1)
 
             If mAngle = GaugeAngles.Angle360 Or mAngle = GaugeAngles.Angle270 Then
-                bBrush = New SolidBrush(oColor)
+                bBrush = New SolidBrush(gBackColor)
                 g.FillEllipse(bBrush, mWidth, mWidth, myWidth - 2 * mWidth, myHeight - 2 * mWidth)
             ElseIf mAngle = GaugeAngles.Angle90 Then
-                daBrush = New SolidBrush(oColor)
+                daBrush = New SolidBrush(gBackColor)
                 g.FillEllipse(daBrush, mWidth, mWidth, myWidth - 2 * mWidth, myHeight - 2 * mWidth)
             ElseIf mAngle = GaugeAngles.Angle180 Then
-                cBrush = New SolidBrush(oColor)
+                cBrush = New SolidBrush(gBackColor)
                 g.FillEllipse(cBrush, mWidth, mWidth, myWidth - 2 * mWidth, myHeight - 2 * mWidth)
             End If
 
-            rect1 = New Rectangle
             rect1 = New Rectangle(0, 0, Me.Width, Me.Height)
             g.SetClip(rect1)
 
-            ' The sweep is widened by iangleplus only while the arcs are drawn. It must be
+            ' The sweep is widened by sweepOverrun only while the arcs are drawn. It must be
             ' restored before the tick loop and the label branches, which compare mAngle against
             ' the GaugeAngles values.
-            mAngle = mAngle + iangleplus
+            mAngle = mAngle + sweepOverrun
 
             ' A black arc 2 px wider than the bands sits underneath them as an outline.
-            g.DrawArc(whitep, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle, mAngle)
+            g.DrawArc(blackPen, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle, mAngle)
 
             ' Each range sweep is a share of the dial. On a 270 dial with gP1 50 and gP2 25, range
             ' 1 is 135 and range 2 rounds from 67.5 to 68. Range 3 also rounds from 67.5 to 68,
             ' starting at -180 + 135 + 67.5 = 22.5, which rounds to 22.
             ang1 = mAngle * (gP1 / 100)
-            g.DrawArc(OKpen, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle, ang1)
+            g.DrawArc(darkPen1, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle, ang1)
             ang1 = mAngle * (gP2 / 100)
-            g.DrawArc(bigpen, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), CInt(mStartAngle + (mAngle * (gP1 / 100))), ang1)
+            g.DrawArc(darkPen2, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), CInt(mStartAngle + (mAngle * (gP1 / 100))), ang1)
             ang1 = mAngle - ((mAngle * (gP1 / 100)) + (mAngle * (gP2 / 100)))
             ang2 = mStartAngle + (mAngle * (gP1 / 100)) + (mAngle * (gP2 / 100))
 
-            g.DrawArc(littlepen, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), ang2, ang1)
+            g.DrawArc(darkPen3, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), ang2, ang1)
 
             ang1 = mAngle * (gP1 / 100)
             ' The bright pens are half as wide and go over the darker full-width bands drawn
@@ -328,20 +327,20 @@ Public Class Gauge
             g.DrawArc(mypen1, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle, ang1)
 
             ang1 = (mAngle * (gP2 / 100))
-            g.DrawArc(mypen3, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle + CInt(mAngle * (gP1 / 100)), ang1)
+            g.DrawArc(mypen2, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), mStartAngle + CInt(mAngle * (gP1 / 100)), ang1)
 
             ang1 = mAngle - ((mAngle * (gP1 / 100)) + (mAngle * (gP2 / 100)))
             ang2 = mStartAngle + (mAngle * (gP1 / 100)) + (mAngle * (gP2 / 100))
 
-            g.DrawArc(mypen2, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), ang2, ang1)
+            g.DrawArc(mypen3, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), ang2, ang1)
 
-            mAngle = mAngle - iangleplus
+            mAngle = mAngle - sweepOverrun
             '*to stop white line with odd screens
-            whitep.Dispose()
-            mypen2.Dispose()
-            whitep = New Pen(Color.Black, mWidth * 0.3)
+            blackPen.Dispose()
+            mypen3.Dispose()
+            blackPen = New Pen(Color.Black, mWidth * 0.3)
 
-            mypen2 = New Pen(Color.Black, mWidth * 0.6)
+            mypen3 = New Pen(Color.Black, mWidth * 0.6)
             ' One-degree ticks are drawn every 5 degrees. Every fourth one, where the angle is
             ' divisible by 4, is drawn thicker.
             For i = mStartAngle To mStartAngle + mAngle Step 5
@@ -349,17 +348,17 @@ Public Class Gauge
                 ' the first tick.
                 If i >= mStartAngle + mAngle Then Exit For
                 If i Mod 4 = 0 Then
-                    g.DrawArc(mypen2, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), i, 1)
+                    g.DrawArc(mypen3, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), i, 1)
                 Else
-                    g.DrawArc(whitep, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), i, 1)
+                    g.DrawArc(blackPen, mWidth, mWidth, myWidth - (mWidth * 2), myHeight - (mWidth * 2), i, 1)
                 End If
             Next
 
             '****Now add NEEDLE
             Try
-                mypen3.Dispose()
+                mypen2.Dispose()
                 If daBrush IsNot Nothing Then daBrush.Dispose()
-                mypen3 = New Pen(Me.ForeColor, mWidth - (mWidth / 2))
+                mypen2 = New Pen(Me.ForeColor, mWidth - (mWidth / 2))
                 daBrush = New SolidBrush(Me.ForeColor)
                 g.TranslateTransform(myWidth / 2, myHeight / 2)
 
@@ -367,8 +366,8 @@ Public Class Gauge
                 ' and value 25 on a 180 dial give 45 degrees clockwise from the start. If Max
                 ' equals Min, the Integer conversion throws and the Catch below skips the needle
                 ' and the labels; Finally still copies the dial to the screen.
-                angle3 = ((iVal - mMin) / (mMax - mMin)) * mAngle
-                g.RotateTransform(angle3)
+                needleAngle = ((iVal - mMin) / (mMax - mMin)) * mAngle
+                g.RotateTransform(needleAngle)
 
                 ' The needle points along -X, the 9 o'clock direction that a start angle of -180
                 ' uses, so at Min it lies on the start of the dial. With myHeight 180 the tip is
@@ -382,8 +381,8 @@ Public Class Gauge
 
                 g.FillPolygon(daBrush, ps)
 
-                rr = myHeight / 15
-                g.FillEllipse(daBrush, CSng((0 - rr) / 2), CSng((0 - rr) / 2), rr, rr)
+                hubSize = myHeight / 15
+                g.FillEllipse(daBrush, CSng((0 - hubSize) / 2), CSng((0 - hubSize) / 2), hubSize, hubSize)
 
                 ' The graphics object is recreated from the same bitmap to drop the translate and
                 ' rotate used for the needle. Only the centring is reapplied for the labels.
@@ -395,9 +394,9 @@ Public Class Gauge
                     bw = mMax - mMin
                     If mAngle = GaugeAngles.Angle180 Then
                         Dim l, r, mid As String
-                        l = SigDigits(CStr(mMin), mSD)
-                        r = SigDigits(CStr(mMax), mSD)
-                        mid = SigDigits(CStr((mMin + mMax) / 2), mSD)
+                        l = SigDigits(mMin, mSD)
+                        r = SigDigits(mMax, mSD)
+                        mid = SigDigits((mMin + mMax) / 2, mSD)
 
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Me.Font.Size)
                         ' Text width is estimated as font size times character count. For example,
@@ -420,8 +419,8 @@ Public Class Gauge
 
                     ElseIf mAngle = GaugeAngles.Angle90 Then
                         Dim l, r As String
-                        l = SigDigits(CStr(mMin), mSD)
-                        r = SigDigits(CStr(mMax), mSD)
+                        l = SigDigits(mMin, mSD)
+                        r = SigDigits(mMax, mSD)
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Me.Font.Size)
                         g.DrawString(r, Me.Font, daBrush, -(Me.Font.Size * (Len(r) - 1)), -(myHeight / 2 - (mWidth * 2)))
 
@@ -436,10 +435,10 @@ Public Class Gauge
                         Dim l, m, lm, hm As String
                         Dim ph, pw As Integer
 
-                        l = SigDigits(CStr(mMin), mSD)
-                        m = SigDigits(CStr((mMin + mMax) / 2), mSD)
-                        lm = SigDigits(CStr(mMin + (mMax - mMin) / 4), mSD)
-                        hm = SigDigits(CStr(mMin + 3 * (mMax - mMin) / 4), mSD)
+                        l = SigDigits(mMin, mSD)
+                        m = SigDigits((mMin + mMax) / 2, mSD)
+                        lm = SigDigits(mMin + (mMax - mMin) / 4, mSD)
+                        hm = SigDigits(mMin + 3 * (mMax - mMin) / 4, mSD)
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Font.Size / 2)
                         g.DrawString(m, Me.Font, daBrush, (myWidth / 2 - (mWidth * 2)) - (Font.Size * (Len(m) - 0)), -Font.Size / 2)
 
@@ -469,10 +468,10 @@ Public Class Gauge
 
                         Dim ph, pw As Integer
                         Dim l, m, lm, hm As String
-                        l = SigDigits(CStr(mMin), mSD)
-                        m = SigDigits(CStr(mMin + 2 * (mMax - mMin) / 3), mSD)
-                        lm = SigDigits(CStr(mMin + (mMax - mMin) / 3), mSD)
-                        hm = SigDigits(CStr(mMax), mSD)
+                        l = SigDigits(mMin, mSD)
+                        m = SigDigits(mMin + 2 * (mMax - mMin) / 3, mSD)
+                        lm = SigDigits(mMin + (mMax - mMin) / 3, mSD)
+                        hm = SigDigits(mMax, mSD)
 
                         g.DrawString(l, Me.Font, daBrush, -(myWidth / 2 - (mWidth * 2)), -Me.Font.Size)
                         g.DrawString(m, Me.Font, daBrush, (myWidth / 2 - (mWidth * 2)) - (Me.Font.Size * Len(m)), -Me.Font.Size)
@@ -504,7 +503,7 @@ Public Class Gauge
                 g.Dispose()
                 gg.DrawImage(bmp, 0, 0, Me.Width, Me.Height)
                 If pg Is Nothing Then gg.Dispose()
-                For Each d As IDisposable In New IDisposable() {mypen1, mypen2, mypen3, OKpen, bigpen, littlepen, whitep, bBrush, cBrush, daBrush, bmp}
+                For Each d As IDisposable In New IDisposable() {mypen1, mypen2, mypen3, darkPen1, darkPen2, darkPen3, blackPen, bBrush, cBrush, daBrush, bmp}
                     If d IsNot Nothing Then d.Dispose()
                 Next
             End Try
@@ -583,13 +582,12 @@ Public Class Gauge
     End Sub
 
     Private Sub Gauge_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        PaintScreen(pg:=e.Graphics)
+        PaintScreen(e.Graphics)
 
     End Sub
 
     Private Function SigDigits(ByVal inVal As Double, ByVal i As Integer) As String
-        ' Fixed-point text, e.g. 12.345 with 1 place gives "12.3". Callers that pass CStr(...)
-        ' rely on the string being converted back to Double, since Option Strict is off.
+        ' Fixed-point text, e.g. 12.345 with 1 place gives "12.3".
         Return inVal.ToString("F" & i)
     End Function
 #Region "License Checking"
