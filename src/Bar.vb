@@ -22,18 +22,15 @@ Public Class Bar
     Private mMin As Double = 0
     Private myHeight As Integer
     Private myWidth As Integer
+    Private mStopColor As Color = Color.Red
+    Private mStartColor As Color = Color.Yellow
     ''' <summary>
-    ''' mcolor1 backs StopColor and mcolor2 backs StartColor.
+    ''' These are recomputed from mStopColor and mStartColor on every paint, so their initial values
+    ''' are overwritten.
     ''' </summary>
-    Private mcolor1 As Color = Color.Red
-    Private mcolor2 As Color = Color.Yellow
-    ''' <summary>
-    ''' These are recomputed from mcolor1/mcolor2 on every paint, so their initial values are
-    ''' overwritten.
-    ''' </summary>
-    Private dColor1 As Color = Color.Red
-    Private dColor2 As Color = Color.DarkGoldenrod
-    Private myBars As Integer = 10
+    Private dStopColor As Color = Color.Red
+    Private dStartColor As Color = Color.DarkGoldenrod
+    Private mLEDBars As Integer = 10
     Private bExpired As Boolean
     Private mStyle As BarStyles = BarStyles.Solid
     Private bLoaded As Boolean
@@ -63,10 +60,10 @@ Public Class Bar
     System.ComponentModel.DescriptionAttribute("The number of Bars for the LED Style"), _
     System.ComponentModel.Browsable(True)> Public Property LEDBars() As Integer
         Get
-            Return myBars
+            Return mLEDBars
         End Get
         Set(ByVal Value As Integer)
-            myBars = Value
+            mLEDBars = Value
             PaintBackground()
         End Set
     End Property
@@ -86,10 +83,10 @@ Public Class Bar
     System.ComponentModel.DescriptionAttribute("Start color for a gradient bar"), _
     System.ComponentModel.Browsable(True)> Public Property StartColor() As Color
         Get
-            Return mcolor2
+            Return mStartColor
         End Get
         Set(ByVal Value As Color)
-            mcolor2 = Value
+            mStartColor = Value
             PaintBackground()
         End Set
     End Property
@@ -98,10 +95,10 @@ Public Class Bar
   System.ComponentModel.DescriptionAttribute("Ending color for a gradient bar"), _
   System.ComponentModel.Browsable(True)> Public Property StopColor() As Color
         Get
-            Return mcolor1
+            Return mStopColor
         End Get
         Set(ByVal Value As Color)
-            mcolor1 = Value
+            mStopColor = Value
             PaintBackground()
         End Set
     End Property
@@ -163,19 +160,19 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
     Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         Dim bm As Bitmap
         Dim bmGr As Graphics
-        Dim bmGrImg As Graphics
+        Dim screenGraphics As Graphics
         Dim aPen As Pen
         Dim aRect As Rectangle
 
-        Dim brush As System.Drawing.Drawing2D.LinearGradientBrush
-        Dim brush2 As System.Drawing.Drawing2D.LinearGradientBrush
+        Dim darkBrush As System.Drawing.Drawing2D.LinearGradientBrush
+        Dim brightBrush As System.Drawing.Drawing2D.LinearGradientBrush
         Dim solidBrush As SolidBrush
 
         Dim blackBrush As SolidBrush
         Dim redBrush As SolidBrush
 
         Dim useHeight As Integer
-        Dim lv As Double
+        Dim segmentHeight As Double
         Dim c As Integer
         Dim y As Integer
         Dim area As Rectangle
@@ -187,13 +184,13 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
 
             bm = New Bitmap(Me.Width, Me.Height)
             bmGr = Graphics.FromImage(bm)
-            bmGrImg = If(pg, Me.CreateGraphics())
+            screenGraphics = If(pg, Me.CreateGraphics())
 
             If bExpired = False Then
                 ' Each channel is halved, and the three-argument FromArgb makes the result opaque.
                 ' E.g. 255 becomes 127.5, which rounds to even: 128.
-                dColor1 = Color.FromArgb(mcolor1.R * 0.5, mcolor1.G * 0.5, mcolor1.B * 0.5)
-                dColor2 = Color.FromArgb(mcolor2.R * 0.5, mcolor2.G * 0.5, mcolor2.B * 0.5)
+                dStopColor = Color.FromArgb(mStopColor.R * 0.5, mStopColor.G * 0.5, mStopColor.B * 0.5)
+                dStartColor = Color.FromArgb(mStartColor.R * 0.5, mStartColor.G * 0.5, mStartColor.B * 0.5)
 
                 ' Rotating 180 degrees about the centre, then shifting by half the height, puts
                 ' local y = 0 on the bottom edge with y growing upward. Fills starting at 0
@@ -213,46 +210,46 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
 
                 ' The gradient rectangle is a quarter of the width plus 4. E.g. width 36 gives 13
                 ' px, so the default tiling repeats it across the bar.
-                brush = New System.Drawing.Drawing2D.LinearGradientBrush(New RectangleF(0, 0, (myWidth / 4 + 4), myHeight), dColor2, dColor1, 1)
-                brush2 = New System.Drawing.Drawing2D.LinearGradientBrush(New RectangleF(0, 0, (myWidth / 4 + 4), myHeight), mcolor2, mcolor1, 1)
+                darkBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New RectangleF(0, 0, (myWidth / 4 + 4), myHeight), dStartColor, dStopColor, 1)
+                brightBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New RectangleF(0, 0, (myWidth / 4 + 4), myHeight), mStartColor, mStopColor, 1)
                 solidBrush = New SolidBrush(Me.BackColor)
 
                 If mStyle = BarStyles.Darkened Then
-                    bmGr.FillRectangle(brush, New RectangleF(-Me.Width / 2, 0, myWidth, myHeight))
+                    bmGr.FillRectangle(darkBrush, New RectangleF(-Me.Width / 2, 0, myWidth, myHeight))
                 ElseIf mStyle = BarStyles.Solid Then
                     bmGr.FillRectangle(solidBrush, New RectangleF(-Me.Width / 2, 0, myWidth, myHeight))
                 ElseIf mStyle = BarStyles.LED Then
-                    bmGr.FillRectangle(brush, New RectangleF(-Me.Width / 2, 0, myWidth, myHeight))
+                    bmGr.FillRectangle(darkBrush, New RectangleF(-Me.Width / 2, 0, myWidth, myHeight))
                 End If
 
                 ' Segment height, e.g. 104 / 10 = 10.4 px.
-                lv = myHeight / myBars
+                segmentHeight = myHeight / mLEDBars
 
                 If mStyle = BarStyles.LED Then
                     ' Finds the first boundary above useHeight and lights only the whole segments
                     ' below it. E.g. 52 px with 10.4 px segments lights 5. The extra iteration
                     ' lets a full bar reach the top.
-                    For c = 1 To myBars + 1
-                        If useHeight < (lv * c) Then
-                            y = lv * (c - 1)
+                    For c = 1 To mLEDBars + 1
+                        If useHeight < (segmentHeight * c) Then
+                            y = segmentHeight * (c - 1)
                             Exit For
                         End If
                     Next
 
-                    bmGr.FillRectangle(brush2, New RectangleF(-Me.Width / 2, 0, myWidth, y))
+                    bmGr.FillRectangle(brightBrush, New RectangleF(-Me.Width / 2, 0, myWidth, y))
 
                     ' 2 px black outlines mark the segment edges over both fills.
-                    For c = 0 To myBars
-                        aRect = New Rectangle((-Me.Width / 2) + 1, (lv * c), (myWidth) - 1, (lv * (c + 1)))
+                    For c = 0 To mLEDBars
+                        aRect = New Rectangle((-Me.Width / 2) + 1, (segmentHeight * c), (myWidth) - 1, (segmentHeight * (c + 1)))
                         aPen = New Pen(Color.Black, 2)
                         bmGr.DrawRectangle(aPen, aRect)
                         aPen.Dispose()
                     Next
                 Else
-                    bmGr.FillRectangle(brush2, New RectangleF(-Me.Width / 2, 0, myWidth, useHeight))
+                    bmGr.FillRectangle(brightBrush, New RectangleF(-Me.Width / 2, 0, myWidth, useHeight))
                 End If
-                brush.Dispose()
-                brush2.Dispose()
+                darkBrush.Dispose()
+                brightBrush.Dispose()
                 solidBrush.Dispose()
             Else
                 ' Once expired, the bar is replaced by black with red text.
@@ -265,13 +262,13 @@ System.ComponentModel.Browsable(True)> Public Property Max() As Double
                 redBrush.Dispose()
             End If
             bmGr.Dispose()
-            bmGrImg.DrawImage(bm, 0, 0, Me.Width, Me.Height)
+            screenGraphics.DrawImage(bm, 0, 0, Me.Width, Me.Height)
         Catch
 
         Finally
             ' The bitmap and a Graphics made here are released even after a failed draw.
             If bm IsNot Nothing Then bm.Dispose()
-            If pg Is Nothing And bmGrImg IsNot Nothing Then bmGrImg.Dispose()
+            If pg Is Nothing And screenGraphics IsNot Nothing Then screenGraphics.Dispose()
         End Try
     End Sub
 
