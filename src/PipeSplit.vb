@@ -48,7 +48,7 @@ Public Class PipeSplit
             Magnet = bMagnet
         End Get
         Set(ByVal Value As Boolean)
-            ' False stops all snapping, though moves are still counted in cNum6.
+            ' False stops all snapping, though moves are still counted in snapCount.
             bMagnet = Value
         End Set
     End Property
@@ -56,10 +56,10 @@ Public Class PipeSplit
     <System.ComponentModel.Category("Appearance"), System.ComponentModel.Description(""), System.ComponentModel.Browsable(True)> _
     Public Property Angle() As PipeSplitAngles
         Get
-            Angle = CType(mAngle, PipeSplitAngles)
+            Angle = mAngle
         End Get
         Set(ByVal Value As PipeSplitAngles)
-            mAngle = CType(Value, Integer)
+            mAngle = Value
             ' Draws at once, then queues a full repaint that draws again through Paint.
             PaintBackground()
             Dim cR As New Rectangle(0, 0, Me.Width, Me.Height)
@@ -71,10 +71,10 @@ Public Class PipeSplit
     <System.ComponentModel.Category("Appearance"), System.ComponentModel.Description(""), System.ComponentModel.Browsable(True)> _
     Public Property Style() As PipeSplitStyles
         Get
-            Style = CType(mStyle, PipeSplitStyles)
+            Style = mStyle
         End Get
         Set(ByVal Value As PipeSplitStyles)
-            mStyle = CType(Value, Integer)
+            mStyle = Value
             Dim cR As New Rectangle(0, 0, Me.Width, Me.Height)
             Me.Invalidate(cR)
             PaintBackground()
@@ -90,22 +90,22 @@ Public Class PipeSplit
     ''' </summary>
     Private Sub PaintBackground(Optional ByVal pg As Graphics = Nothing)
         If Not bLoaded Then Exit Sub
-        Dim uImage As Image
+        Dim splitImage As Image
         Dim g2 As Graphics = Nothing
 
         Try
-            ' The integer value of the style picks the image: 0 uses PictureBox1 through 3 for
-            ' PictureBox4, so the PipeSplitStyles members must keep that order. Any other value
-            ' leaves uImage Nothing; DrawImage then throws, and the empty Catch skips the frame.
+            ' Each style picks its image, TwoWay PictureBox1 through TJunction PictureBox4. Any
+            ' other value leaves splitImage Nothing; DrawImage then throws, and the empty Catch
+            ' skips the frame.
             Select Case mStyle
-                Case 0
-                    uImage = PictureBox1.Image
-                Case 1
-                    uImage = PictureBox2.Image
-                Case 2
-                    uImage = PictureBox3.Image
-                Case 3
-                    uImage = PictureBox4.Image
+                Case PipeSplitStyles.TwoWay
+                    splitImage = PictureBox1.Image
+                Case PipeSplitStyles.ThreeWay
+                    splitImage = PictureBox2.Image
+                Case PipeSplitStyles.DiverterValve
+                    splitImage = PictureBox3.Image
+                Case PipeSplitStyles.TJunction
+                    splitImage = PictureBox4.Image
             End Select
 
             g2 = If(pg, Me.CreateGraphics)
@@ -122,17 +122,17 @@ Public Class PipeSplit
                 ' Tints by adding an offset to each channel; see Translate.
                 ia.SetColorMatrix(Translate(tColor.R, tColor.G, tColor.B))
                 Select Case mAngle
-                    Case 0, 180, 360
+                    Case PipeSplitAngles.Angle0, PipeSplitAngles.Angle180, 360
                         ' Rectangle takes Integer arguments, and halves round to even. Example: a
                         ' 64 x 56 control gives (-34, -29, 66, 57), covering x -34 to 32 and y -29
                         ' to 28.
-                        Dim pcR As New Rectangle(-Me.Width / 2 - 2, -Me.Height / 2 - 1, Me.Width + 2, Me.Height + 1)
-                        g2.DrawImage(uImage, pcR, 0, 0, uImage.Width, uImage.Height, GraphicsUnit.Pixel, ia)
-                    Case 90, 270
+                        Dim destRect As New Rectangle(-Me.Width / 2 - 2, -Me.Height / 2 - 1, Me.Width + 2, Me.Height + 1)
+                        g2.DrawImage(splitImage, destRect, 0, 0, splitImage.Width, splitImage.Height, GraphicsUnit.Pixel, ia)
+                    Case PipeSplitAngles.Angle90, PipeSplitAngles.Angle270
                         ' Width and height swap at 90 and 270 degrees so the rotated image fills
                         ' the unrotated control.
-                        Dim pcR As New Rectangle(-Me.Height / 2 - 2, -Me.Width / 2 - 1, Me.Height + 2, Me.Width + 1)
-                        g2.DrawImage(uImage, pcR, 0, 0, uImage.Width, uImage.Height, GraphicsUnit.Pixel, ia)
+                        Dim destRect As New Rectangle(-Me.Height / 2 - 2, -Me.Width / 2 - 1, Me.Height + 2, Me.Width + 1)
+                        g2.DrawImage(splitImage, destRect, 0, 0, splitImage.Width, splitImage.Height, GraphicsUnit.Pixel, ia)
                 End Select
                 ia.Dispose()
             Else
@@ -204,7 +204,6 @@ Public Class PipeSplit
         Dim iControl As Control
         Dim iPipe As PipeControl
         Dim r1, r2 As Rectangle
-        Dim rPipe As PipeSplitAngles
         Try
             ' Only controls placed directly on the form are scanned, not those inside panels or
             ' other containers. When ParentForm is Nothing the loop throws, and the piece stays
@@ -222,8 +221,7 @@ Public Class PipeSplit
                     If r1.IntersectsWith(r2) Then
                         'Pipe intersection detected
                         iPipe = iControl
-                        rPipe = Angle()
-                        Select Case rPipe
+                        Select Case Angle
                             Case PipeSplitAngles.Angle0
                                 If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
                                     'Add new segment either up or down
@@ -323,22 +321,21 @@ Public Class PipeSplit
         End Try
     End Sub
     ''' <summary>
-    ''' Snaps a two-way piece four times the pipe thickness and holds the side chosen in cNum3 for
-    ''' 500 ms.
+    ''' Snaps a two-way piece four times the pipe thickness and holds the side chosen in twoWaySide
+    ''' for 500 ms.
     ''' </summary>
     Private Sub TwoWay()
         Dim iControl As Control
         Dim iPipe As PipeControl
         Dim r1, r2 As Rectangle
         Dim i As Double
-        Dim rPipe As PipeSplitAngles
         Try
             i = 4
             ' A new window clears the held side, so after 500 ms the piece may snap to the other
             ' side again.
-            If cDate3 < Now Then
-                cDate3 = Now.AddMilliseconds(500)
-                cNum3 = 0
+            If twoWayUntil < Now Then
+                twoWayUntil = Now.AddMilliseconds(500)
+                twoWaySide = 0
             End If
             For Each iControl In Me.ParentForm.Controls
                 If InStr(UCase(iControl.ToString), "PIPECONTROL") > 0 Then
@@ -347,8 +344,7 @@ Public Class PipeSplit
                     If r1.IntersectsWith(r2) Then
                         'Pipe intersection detected
                         iPipe = iControl
-                        rPipe = Angle()
-                        Select Case rPipe
+                        Select Case Angle
                             Case PipeSplitAngles.Angle0
                                 If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
                                     If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) Then
@@ -359,23 +355,23 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left + iPipe.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height * 0.2)
                                     Else
-                                        ' The lower-left snap is refused while cNum3 holds 2, and
-                                        ' the upper-left branch below is refused while it holds 1.
+                                        ' The lower-left snap is refused while twoWaySide holds 2,
+                                        ' and the upper-left branch below is refused while it holds 1.
                                         ' When the held side blocks the only matching branch,
                                         ' nothing moves.
-                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum3 <> 2 Then
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And twoWaySide <> 2 Then
                                             Me.Height = iPipe.Height * i
                                             Me.Width = iPipe.Height * i
                                             Me.Left = iPipe.Left - Me.Width
                                             Me.Top = iPipe.Top - (iPipe.Height * 0.3)
-                                            cNum3 = 1
+                                            twoWaySide = 1
                                         Else
-                                            If cNum3 <> 1 Then
+                                            If twoWaySide <> 1 Then
                                                 Me.Height = iPipe.Height * i
                                                 Me.Width = iPipe.Height * i
                                                 Me.Left = iPipe.Left - Me.Width
                                                 Me.Top = iPipe.Top - (Me.Height * 0.75)
-                                                cNum3 = 2
+                                                twoWaySide = 2
                                             End If
                                         End If
                                     End If
@@ -391,19 +387,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.7)
                                         Me.Top = iPipe.Top + iPipe.Height
                                     Else
-                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum3 <> 2 Then
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And twoWaySide <> 2 Then
                                             Me.Height = iPipe.Width * i
                                             Me.Width = iPipe.Width * i
                                             Me.Left = iPipe.Left - (iPipe.Width * 0.2)
                                             Me.Top = iPipe.Top - Me.Height
-                                            cNum3 = 1
+                                            twoWaySide = 1
                                         Else
-                                            If cNum3 <> 1 Then
+                                            If twoWaySide <> 1 Then
                                                 Me.Height = iPipe.Width * i
                                                 Me.Width = iPipe.Width * i
                                                 Me.Left = iPipe.Left - (iPipe.Width * 2.75)
                                                 Me.Top = iPipe.Top - Me.Height
-                                                cNum3 = 2
+                                                twoWaySide = 2
                                             End If
                                         End If
                                     End If
@@ -416,19 +412,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height * 0.7)
                                     Else
-                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum3 <> 2 Then
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And twoWaySide <> 2 Then
                                             Me.Height = iPipe.Height * i
                                             Me.Width = iPipe.Height * i
                                             Me.Left = iPipe.Left + iPipe.Width
                                             Me.Top = iPipe.Top - (iPipe.Height * 0.2)
-                                            cNum3 = 1
+                                            twoWaySide = 1
                                         Else
-                                            If cNum3 <> 1 Then
+                                            If twoWaySide <> 1 Then
                                                 Me.Height = iPipe.Height * i
                                                 Me.Width = iPipe.Height * i
                                                 Me.Left = iPipe.Left + iPipe.Width
                                                 Me.Top = iPipe.Top - (Me.Height * 0.7)
-                                                cNum3 = 2
+                                                twoWaySide = 2
                                             End If
                                         End If
                                     End If
@@ -441,19 +437,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.2)
                                         Me.Top = iPipe.Top - Me.Height
                                     Else
-                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum3 <> 2 Then
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And twoWaySide <> 2 Then
                                             Me.Height = iPipe.Width * i
                                             Me.Width = iPipe.Width * i
                                             Me.Left = iPipe.Left - (iPipe.Width * 0.4)
                                             Me.Top = iPipe.Top + iPipe.Height
-                                            cNum3 = 1
+                                            twoWaySide = 1
                                         Else
-                                            If cNum3 <> 1 Then
+                                            If twoWaySide <> 1 Then
                                                 Me.Height = iPipe.Width * i
                                                 Me.Width = iPipe.Width * i
                                                 Me.Left = iPipe.Left - (iPipe.Width * 2.9)
                                                 Me.Top = iPipe.Top + iPipe.Height
-                                                cNum3 = 2
+                                                twoWaySide = 2
                                             End If
                                         End If
                                     End If
@@ -466,19 +462,19 @@ Public Class PipeSplit
         End Try
     End Sub
     ''' <summary>
-    ''' Snaps a diverter 2.5 times the pipe thickness and holds the side chosen in cNum4 for 500 ms.
+    ''' Snaps a diverter 2.5 times the pipe thickness and holds the side chosen in diverterSide for
+    ''' 500 ms.
     ''' </summary>
     Private Sub Diverter()
         Dim iControl As Control
         Dim iPipe As PipeControl
         Dim r1, r2 As Rectangle
         Dim i As Double
-        Dim rPipe As PipeSplitAngles
         Try
             i = 2.5
-            If cDate4 < Now Then
-                cDate4 = Now.AddMilliseconds(500)
-                cNum4 = 0
+            If diverterUntil < Now Then
+                diverterUntil = Now.AddMilliseconds(500)
+                diverterSide = 0
             End If
             For Each iControl In Me.ParentForm.Controls
                 If InStr(UCase(iControl.ToString), "PIPECONTROL") > 0 Then
@@ -487,8 +483,7 @@ Public Class PipeSplit
                     If r1.IntersectsWith(r2) Then
                         'Pipe intersection detected
                         iPipe = iControl
-                        rPipe = Angle()
-                        Select Case rPipe
+                        Select Case Angle
                             Case PipeSplitAngles.Angle0
                                 If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
                                     If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) Then
@@ -500,19 +495,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left + iPipe.Width - 1
                                         Me.Top = iPipe.Top - Me.Height + iPipe.Height
                                     Else
-                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And diverterSide <> 2 Then
                                             Me.Height = iPipe.Height * i
                                             Me.Width = iPipe.Height * i
                                             Me.Left = iPipe.Left - Me.Width + 1
                                             Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                            cNum4 = 1
+                                            diverterSide = 1
                                         Else
-                                            If cNum4 <> 1 Then
+                                            If diverterSide <> 1 Then
                                                 Me.Height = iPipe.Height * i
                                                 Me.Width = iPipe.Height * i
                                                 Me.Left = iPipe.Left - Me.Width + 1
                                                 Me.Top = iPipe.Top - Me.Height + iPipe.Height
-                                                cNum4 = 2
+                                                diverterSide = 2
                                             End If
                                         End If
                                     End If
@@ -525,19 +520,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                         Me.Top = iPipe.Top + iPipe.Height - 1
                                     Else
-                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And diverterSide <> 2 Then
                                             Me.Height = iPipe.Width * i
                                             Me.Width = iPipe.Width * i
                                             Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                             Me.Top = iPipe.Top - Me.Height + 1
-                                            cNum4 = 1
+                                            diverterSide = 1
                                         Else
-                                            If cNum4 <> 1 Then
+                                            If diverterSide <> 1 Then
                                                 Me.Height = iPipe.Width * i
                                                 Me.Width = iPipe.Width * i
                                                 Me.Left = iPipe.Left - (iPipe.Width * 1.5)
                                                 Me.Top = iPipe.Top - Me.Height + 1
-                                                cNum4 = 2
+                                                diverterSide = 2
                                             End If
                                         End If
                                     End If
@@ -550,19 +545,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - Me.Width + 1
                                         Me.Top = iPipe.Top - (iPipe.Height * 0.1)
                                     Else
-                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And cNum4 <> 2 Then
+                                        If Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) And diverterSide <> 2 Then
                                             Me.Height = iPipe.Height * i
                                             Me.Width = iPipe.Height * i
                                             Me.Left = iPipe.Left + iPipe.Width - 1
                                             Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                            cNum4 = 1
+                                            diverterSide = 1
                                         Else
-                                            If cNum4 <> 1 Then
+                                            If diverterSide <> 1 Then
                                                 Me.Height = iPipe.Height * i
                                                 Me.Width = iPipe.Height * i
                                                 Me.Left = iPipe.Left + iPipe.Width - 1
                                                 Me.Top = iPipe.Top - (Me.Height * 0.6)
-                                                cNum4 = 2
+                                                diverterSide = 2
                                             End If
                                         End If
                                     End If
@@ -575,19 +570,19 @@ Public Class PipeSplit
                                         Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
                                         Me.Top = iPipe.Top - Me.Height
                                     Else
-                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And cNum4 <> 2 Then
+                                        If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) And diverterSide <> 2 Then
                                             Me.Height = iPipe.Width * i
                                             Me.Width = iPipe.Width * i
                                             Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                             Me.Top = iPipe.Top + iPipe.Height - 1
-                                            cNum4 = 1
+                                            diverterSide = 1
                                         Else
-                                            If cNum4 <> 1 Then
+                                            If diverterSide <> 1 Then
                                                 Me.Height = iPipe.Width * i
                                                 Me.Width = iPipe.Width * i
                                                 Me.Left = iPipe.Left - (Me.Width / 2) - (iPipe.Width * 0.25)
                                                 Me.Top = iPipe.Top + iPipe.Height - 1
-                                                cNum4 = 2
+                                                diverterSide = 2
                                             End If
                                         End If
                                     End If
@@ -600,20 +595,19 @@ Public Class PipeSplit
         End Try
     End Sub
     ''' <summary>
-    ''' Snaps a three-way piece four times the pipe thickness and holds the side chosen in cNum5 for
-    ''' 500 ms.
+    ''' Snaps a three-way piece four times the pipe thickness and holds the side chosen in
+    ''' threeWaySide for 500 ms.
     ''' </summary>
     Private Sub ThreeWay()
         Dim iControl As Control
         Dim iPipe As PipeControl
         Dim r1, r2 As Rectangle
         Dim i As Double
-        Dim rPipe As PipeSplitAngles
         Try
             i = 4
-            If cDate5 < Now Then
-                cDate5 = Now.AddMilliseconds(500)
-                cNum5 = 0
+            If threeWayUntil < Now Then
+                threeWayUntil = Now.AddMilliseconds(500)
+                threeWaySide = 0
             End If
             For Each iControl In Me.ParentForm.Controls
                 If InStr(UCase(iControl.ToString), "PIPECONTROL") > 0 Then
@@ -622,8 +616,7 @@ Public Class PipeSplit
                     If r1.IntersectsWith(r2) Then
                         'Pipe intersection detected
                         iPipe = iControl
-                        rPipe = Angle()
-                        Select Case rPipe
+                        Select Case Angle
                             Case PipeSplitAngles.Angle0
                                 If iPipe.Angle = PipeAngles.Angle0 Or iPipe.Angle = PipeAngles.Angle180 Then
                                     If Me.Left + (Me.Width / 2) > iPipe.Left + (iPipe.Width / 2) Then
@@ -631,24 +624,24 @@ Public Class PipeSplit
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left + iPipe.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height * 0.5)
-                                    ElseIf Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) + (iPipe.Height / 3) And cNum5 <> 2 And cNum5 <> 3 Then
+                                    ElseIf Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) + (iPipe.Height / 3) And threeWaySide <> 2 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (iPipe.Height * 0.1)
-                                        cNum5 = 1
-                                    ElseIf Me.Top + (Me.Height / 2) < iPipe.Top + (iPipe.Height / 2) - (iPipe.Height / 3) And cNum5 <> 1 And cNum5 <> 3 Then
+                                        threeWaySide = 1
+                                    ElseIf Me.Top + (Me.Height / 2) < iPipe.Top + (iPipe.Height / 2) - (iPipe.Height / 3) And threeWaySide <> 1 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (Me.Height * 0.75)
-                                        cNum5 = 2
+                                        threeWaySide = 2
                                     Else
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height / 2)
-                                        cNum5 = 3
+                                        threeWaySide = 3
                                     End If
                                 End If
                             Case PipeSplitAngles.Angle90
@@ -658,24 +651,24 @@ Public Class PipeSplit
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.4)
                                         Me.Top = iPipe.Top + iPipe.Height
-                                    ElseIf Me.Left + (Me.Width / 2) - (Me.Width / 3) > iPipe.Left + (iPipe.Width / 2) And cNum5 <> 2 And cNum5 <> 3 Then
+                                    ElseIf Me.Left + (Me.Width / 2) - (Me.Width / 3) > iPipe.Left + (iPipe.Width / 2) And threeWaySide <> 2 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                         Me.Top = iPipe.Top - Me.Height
-                                        cNum5 = 1
-                                    ElseIf Me.Left + (Me.Width / 2) + (Me.Width / 3) < iPipe.Left + (iPipe.Width / 2) And cNum5 <> 1 And cNum5 <> 3 Then
+                                        threeWaySide = 1
+                                    ElseIf Me.Left + (Me.Width / 2) + (Me.Width / 3) < iPipe.Left + (iPipe.Width / 2) And threeWaySide <> 1 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (iPipe.Width * 3)
                                         Me.Top = iPipe.Top - Me.Height
-                                        cNum5 = 2
+                                        threeWaySide = 2
                                     Else
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.4)
                                         Me.Top = iPipe.Top - Me.Height
-                                        cNum5 = 3
+                                        threeWaySide = 3
                                     End If
                                 End If
                             Case PipeSplitAngles.Angle180
@@ -685,24 +678,24 @@ Public Class PipeSplit
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left - Me.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height * 0.4)
-                                    ElseIf Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) + (iPipe.Height / 3) And cNum5 <> 2 And cNum5 <> 3 Then
+                                    ElseIf Me.Top + (Me.Height / 2) > iPipe.Top + (iPipe.Height / 2) + (iPipe.Height / 3) And threeWaySide <> 2 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left + iPipe.Width
                                         Me.Top = iPipe.Top - (iPipe.Height * 0.2)
-                                        cNum5 = 1
-                                    ElseIf Me.Top + (Me.Height / 2) < iPipe.Top + (iPipe.Height / 2) - (iPipe.Height / 3) And cNum5 <> 1 And cNum5 <> 3 Then
+                                        threeWaySide = 1
+                                    ElseIf Me.Top + (Me.Height / 2) < iPipe.Top + (iPipe.Height / 2) - (iPipe.Height / 3) And threeWaySide <> 1 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left + iPipe.Width
                                         Me.Top = iPipe.Top - (Me.Height * 0.75)
-                                        cNum5 = 2
+                                        threeWaySide = 2
                                     Else
                                         Me.Height = iPipe.Height * i
                                         Me.Width = iPipe.Height * i
                                         Me.Left = iPipe.Left + iPipe.Width
                                         Me.Top = iPipe.Top - (Me.Height / 2) + (iPipe.Height * 0.4)
-                                        cNum5 = 3
+                                        threeWaySide = 3
                                     End If
                                 End If
                             Case PipeSplitAngles.Angle270
@@ -712,24 +705,24 @@ Public Class PipeSplit
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.5)
                                         Me.Top = iPipe.Top - Me.Height
-                                    ElseIf Me.Left + (Me.Width / 2) - (Me.Width / 3) > iPipe.Left + (iPipe.Width / 2) And cNum5 <> 2 And cNum5 <> 3 Then
+                                    ElseIf Me.Left + (Me.Width / 2) - (Me.Width / 3) > iPipe.Left + (iPipe.Width / 2) And threeWaySide <> 2 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (iPipe.Width * 0.1)
                                         Me.Top = iPipe.Top + iPipe.Height - 1
-                                        cNum5 = 1
-                                    ElseIf Me.Left + (Me.Width / 2) + (Me.Width / 3) < iPipe.Left + (iPipe.Width / 2) And cNum5 <> 1 And cNum5 <> 3 Then
+                                        threeWaySide = 1
+                                    ElseIf Me.Left + (Me.Width / 2) + (Me.Width / 3) < iPipe.Left + (iPipe.Width / 2) And threeWaySide <> 1 And threeWaySide <> 3 Then
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (iPipe.Width * 3)
                                         Me.Top = iPipe.Top + iPipe.Height - 1
-                                        cNum5 = 2
+                                        threeWaySide = 2
                                     Else
                                         Me.Height = iPipe.Width * i
                                         Me.Width = iPipe.Width * i
                                         Me.Left = iPipe.Left - (Me.Width / 2) + (iPipe.Width * 0.5)
                                         Me.Top = iPipe.Top + iPipe.Height - 1
-                                        cNum5 = 3
+                                        threeWaySide = 3
                                     End If
                                 End If
                         End Select
@@ -741,34 +734,33 @@ Public Class PipeSplit
     End Sub
 
     ''' <summary>
-    ''' Each cDateN marks when its 500 ms window ends, and each cNumN holds state for that window.
+    ''' Each ...Until marks when its 500 ms window ends, and the matching ...Side or snapCount holds
+    ''' state for that window.
     ''' They start at Date.MinValue and zero, so the first call always opens a fresh window.
     ''' </summary>
-    Dim cDate3, cDate4, cDate5, cDate6 As Date
+    Dim twoWayUntil, diverterUntil, threeWayUntil, snapUntil As Date
     ''' <summary>
-    ''' In TwoWay, Diverter and ThreeWay the cNum value records which side the piece last snapped to
+    ''' In TwoWay, Diverter and ThreeWay the ...Side value records which side the piece last snapped to
     ''' (1, 2 or 3); zero means no side is held. While the window lasts, a branch for a different
     ''' side is skipped. This keeps the moves caused by the snap itself from flipping the piece
     ''' between two positions.
     ''' </summary>
-    Dim cNum3, cNum4, cNum5, cNum6 As Integer
+    Dim twoWaySide, diverterSide, threeWaySide, snapCount As Integer
 
     ''' <summary>
     ''' Setting Left or Top inside the snap routines raises this event again before they return, so
-    ''' one drag step can re-enter here several times. cNum6 counts entries within a 500 ms window,
-    ''' and snapping stops after the fifth, which bounds that recursion. The window restarts once
-    ''' cDate6 has passed.
+    ''' one drag step can re-enter here several times. snapCount counts entries within a 500 ms
+    ''' window, and snapping stops after the fifth, which bounds that recursion. The window restarts
+    ''' once snapUntil has passed.
     ''' </summary>
     Private Sub PipeSplit_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
-        If cDate6 < Now Then
-            cDate6 = Now.AddMilliseconds(500)
-            cNum6 = 0
+        If snapUntil < Now Then
+            snapUntil = Now.AddMilliseconds(500)
+            snapCount = 0
         End If
-        cNum6 += 1
+        snapCount += 1
         Try
-            ' The snap routine is chosen by enum member here, while the image follows the style's
-            ' integer value.
-            If bMagnet And cNum6 <= 5 Then
+            If bMagnet And snapCount <= 5 Then
                 Select Case Style
                     Case PipeSplitStyles.TJunction
                         TJoint()
