@@ -1,8 +1,7 @@
 Imports System.ComponentModel
-Imports System.Timers
 ''' <summary>
 ''' Draws itself from tmrUpdate on every tick rather than from Paint. Flow markers are kept in
-''' myColl as cPipe objects, oldest first. With Magnet on, moving the pipe onto a PipeJoint or
+''' myColl as Marker objects, oldest first. With Magnet on, moving the pipe onto a PipeJoint or
 ''' PipeSplit on the same form resizes it and snaps it against that part.
 ''' </summary>
 Public Class PipeControl
@@ -17,7 +16,7 @@ Public Class PipeControl
     ''' </summary>
     Private mDir As Integer
     ''' <summary>
-    ''' cPipe markers, oldest first, keyed by their key as a string. Emptied whenever the geometry
+    ''' Flow markers, oldest first, keyed by their key as a string. Emptied whenever the geometry
     ''' changes.
     ''' </summary>
     Private myColl As New Collection
@@ -111,13 +110,13 @@ Public Class PipeControl
             ' leaves the size alone.
             Select Case Value
                 Case PipeAngles.Angle0, PipeAngles.Angle180
-                    If mDir = 3 Or mDir = 2 Then
+                    If mDir = PipeAngles.Angle90 Or mDir = PipeAngles.Angle270 Then
                         Dim X As Integer = Height
                         Height = Width
                         Width = X
                     End If
                 Case PipeAngles.Angle270, PipeAngles.Angle90
-                    If mDir = 0 Or mDir = 1 Then
+                    If mDir = PipeAngles.Angle0 Or mDir = PipeAngles.Angle180 Then
                         Dim X As Integer = Height
                         Height = Width
                         Width = X
@@ -162,19 +161,16 @@ Public Class PipeControl
         Dim bmpDraw As New Bitmap(Width, Height)
         Dim grpDraw As Graphics = Graphics.FromImage(bmpDraw)
         Dim lStep As Long
-        Dim lValue As Long
         Dim lPos As Long
         Dim lHeight As Long
         Dim lWidth As Long
         Dim lLength As Long
 
-        Dim myPoint As Graphics
-        myPoint = Me.CreateGraphics
-        Static lStart As Long
+        Dim screenGraphics As Graphics
+        screenGraphics = Me.CreateGraphics
         ' Static locals keep their values between ticks for this instance; lkey numbers the
         ' markers.
         Static lkey As Long
-        Dim lOffset As Long
 
         'Detmine Exterior Perimeter of Pipe
 
@@ -183,24 +179,24 @@ Public Class PipeControl
             ' so far is still copied to the screen, and the timer is still restarted.
             Try
                 ' mDir 0 and 1 lay the pipe out horizontally, 2 and 3 vertically. lPos is the
-                ' entry edge and lStep the signed pixels per tick: 0 runs left to right, 1 right
-                ' to left, 2 bottom to top, 3 top to bottom.
-                If mDir = 0 Then
+                ' entry edge and lStep the signed pixels per tick: Angle0 runs left to right,
+                ' Angle180 right to left, Angle270 bottom to top, Angle90 top to bottom.
+                If mDir = PipeAngles.Angle0 Then
                     lHeight = Height
                     lWidth = Width
                     lPos = 0
                     lStep = mSpeed
-                ElseIf mDir = 1 Then
+                ElseIf mDir = PipeAngles.Angle180 Then
                     lHeight = Height
                     lWidth = Width
                     lPos = lWidth
                     lStep = mSpeed * -1
-                ElseIf mDir = 2 Then
+                ElseIf mDir = PipeAngles.Angle270 Then
                     lHeight = Height
                     lWidth = Width
                     lPos = lHeight
                     lStep = mSpeed * -1
-                ElseIf mDir = 3 Then
+                ElseIf mDir = PipeAngles.Angle90 Then
                     lHeight = Height
                     lWidth = Width
                     lPos = 0
@@ -247,10 +243,9 @@ Public Class PipeControl
                     ' shows only the bare pipe.
                     If myColl.Count = 0 Then
                         ' The first marker starts at the entry edge.
-                        Dim myPipe As New cPipe
+                        Dim myPipe As New Marker
                         lkey += 1
-                        lValue = CLng(lStart + lOffset + lPos)
-                        myPipe.Pos = lValue
+                        myPipe.Pos = lPos
                         myPipe.key = lkey
                         myColl.Add(myPipe, myPipe.key.ToString)
 
@@ -262,38 +257,38 @@ Public Class PipeControl
                         ' marker stands at the entry edge until Speed is above zero again.
                         Do Until bDone Or mSpeed <= 0
                             myPipe = myColl.Item(myColl.Count)
-                            If mDir = 0 Then
+                            If mDir = PipeAngles.Angle0 Then
                                 ' A new marker is added half a thickness outside the entry edge
                                 ' once the newest is more than half a thickness in. Neighbours
                                 ' therefore end up between one thickness and one thickness plus
                                 ' one step apart. With a 16 px pipe and Speed 5 that is 16 to 21
                                 ' px.
                                 If myPipe.Pos > lLength / 2 Then
-                                    Dim myNewPipe As New cPipe
+                                    Dim myNewPipe As New Marker
                                     lkey += 1
                                     myNewPipe.Pos = CLng(-(lHeight / 2) + lPos)
                                     myNewPipe.key = lkey
                                     myColl.Add(myNewPipe, myNewPipe.key.ToString)
                                 End If
-                            ElseIf mDir = 1 Then
+                            ElseIf mDir = PipeAngles.Angle180 Then
                                 If myPipe.Pos < lWidth - lLength / 2 Then
-                                    Dim myNewPipe As New cPipe
+                                    Dim myNewPipe As New Marker
                                     lkey += 1
                                     myNewPipe.Pos = CLng(lLength / 2 + lPos)
                                     myNewPipe.key = lkey
                                     myColl.Add(myNewPipe, myNewPipe.key.ToString)
                                 End If
-                            ElseIf mDir = 2 Then
+                            ElseIf mDir = PipeAngles.Angle270 Then
                                 If myPipe.Pos < lHeight - lLength / 2 Then
-                                    Dim myNewPipe As New cPipe
+                                    Dim myNewPipe As New Marker
                                     lkey += 1
                                     myNewPipe.Pos = CLng(lLength / 2 + lPos)
                                     myNewPipe.key = lkey
                                     myColl.Add(myNewPipe, myNewPipe.key.ToString)
                                 End If
-                            ElseIf mDir = 3 Then
+                            ElseIf mDir = PipeAngles.Angle90 Then
                                 If myPipe.Pos > lLength / 2 Then
-                                    Dim myNewPipe As New cPipe
+                                    Dim myNewPipe As New Marker
                                     lkey += 1
                                     myNewPipe.Pos = CLng(-(lWidth / 2) + lPos)
                                     myNewPipe.key = lkey
@@ -303,29 +298,25 @@ Public Class PipeControl
                             ' myColl keeps insertion order, so item 1 is always the oldest marker,
                             ' the furthest along, and item Count the newest.
                             myPipe = myColl.Item(1)
-                            If mDir = 0 Then
+                            If mDir = PipeAngles.Angle0 Then
                                 ' Seeding ends once the oldest marker has passed the far edge, and
                                 ' only that one marker is removed.
                                 If myPipe.Pos > lWidth + CLng((lLength / 2) / 2) Then
-                                    Dim sKey As String = myPipe.key.ToString
                                     myColl.Remove(myPipe.key.ToString)
                                     bDone = True
                                 End If
-                            ElseIf mDir = 1 Then
+                            ElseIf mDir = PipeAngles.Angle180 Then
                                 If myPipe.Pos < 0 Then
-                                    Dim sKey As String = myPipe.key.ToString
                                     myColl.Remove(myPipe.key.ToString)
                                     bDone = True
                                 End If
-                            ElseIf mDir = 2 Then
+                            ElseIf mDir = PipeAngles.Angle270 Then
                                 If myPipe.Pos < 0 Then
-                                    Dim sKey As String = myPipe.key.ToString
                                     myColl.Remove(myPipe.key.ToString)
                                     bDone = True
                                 End If
-                            ElseIf mDir = 3 Then
+                            ElseIf mDir = PipeAngles.Angle90 Then
                                 If myPipe.Pos > lHeight + CLng((lLength / 2) / 2) Then
-                                    Dim sKey As String = myPipe.key.ToString
                                     myColl.Remove(myPipe.key.ToString)
                                     bDone = True
                                 End If
@@ -340,15 +331,15 @@ Public Class PipeControl
                         ' Steady state: every marker is moved one step and drawn. Then at most one
                         ' marker is removed at the far end and at most one added at the entry edge
                         ' per tick.
-                        Dim myPipe As cPipe
+                        Dim myPipe As Marker
                         For Each myPipe In myColl
                             myPipe.Pos += lStep
-                            ' mStyle picks the marker shape, drawn in ForeColor: 0 square, 1
-                            ' circle, 2 triangle pointing along the flow, 3 slanted four-sided
-                            ' shape, 4 the same shape plus a thin bar along the pipe's centre
-                            ' line.
+                            ' mStyle picks the marker shape, drawn in ForeColor: a square, a
+                            ' circle, a triangle pointing along the flow, a slanted four-sided
+                            ' shape (Slash), or the same shape plus a thin bar along the pipe's
+                            ' centre line (ScrewFeeder).
                             Select Case mStyle
-                                Case 0
+                                Case PipeStyles.Square
                                     If mDir < 2 Then
                                         ' Markers are half a thickness square and inset a quarter
                                         ' thickness from the wall, so they sit centred across the
@@ -358,13 +349,13 @@ Public Class PipeControl
                                     Else
                                         grpDraw.FillRectangle(brush3, CLng((CLng(lLength) / 2) / 2), CSng(myPipe.Pos), CLng(CLng(lLength) / 2), CLng(CLng(lLength) / 2))
                                     End If
-                                Case 1
+                                Case PipeStyles.Ellipse
                                     If mDir < 2 Then
                                         grpDraw.FillEllipse(brush3, CSng(myPipe.Pos), CSng(CLng((CLng(lLength) / 2) / 2)), CLng(CLng(lLength) / 2), CLng(CLng(lLength) / 2))
                                     Else
                                         grpDraw.FillEllipse(brush3, CLng((CLng(lLength) / 2) / 2), CSng(myPipe.Pos), CLng(CLng(lLength) / 2), CLng(CLng(lLength) / 2))
                                     End If
-                                Case 2
+                                Case PipeStyles.Trangle
                                     ' The triangle's base lies on Pos across the middle half of
                                     ' the pipe, and its tip sits half a thickness ahead in the
                                     ' direction of flow.
@@ -374,10 +365,10 @@ Public Class PipeControl
                                         myPoints(0).Y = (lHeight / 2) / 2
                                         myPoints(1).X = myPipe.Pos
                                         myPoints(1).Y = lHeight - (lHeight / 2) / 2
-                                        If mDir = 0 Then
+                                        If mDir = PipeAngles.Angle0 Then
                                             myPoints(2).X = myPipe.Pos + (lLength / 2)
                                             myPoints(2).Y = lHeight / 2
-                                        ElseIf mDir = 1 Then
+                                        ElseIf mDir = PipeAngles.Angle180 Then
                                             myPoints(2).X = myPipe.Pos - (lLength / 2)
                                             myPoints(2).Y = lHeight / 2
                                         End If
@@ -386,21 +377,21 @@ Public Class PipeControl
                                         myPoints(0).X = (lLength / 2) / 2
                                         myPoints(1).Y = myPipe.Pos
                                         myPoints(1).X = lWidth - (lLength / 2) / 2
-                                        If mDir = 3 Then
+                                        If mDir = PipeAngles.Angle90 Then
                                             myPoints(2).Y = myPipe.Pos + (lLength / 2)
                                             myPoints(2).X = lWidth / 2
-                                        ElseIf mDir = 2 Then
+                                        ElseIf mDir = PipeAngles.Angle270 Then
                                             myPoints(2).Y = myPipe.Pos - (lLength / 2)
                                             myPoints(2).X = lWidth / 2
                                         End If
                                     End If
                                     grpDraw.FillPolygon(brush3, myPoints)
-                                Case 3
+                                Case PipeStyles.Slash
                                     Dim myPoints(3) As PointF
                                     If mDir < 2 Then
                                         myPoints(0).X = myPipe.Pos
                                         myPoints(0).Y = (lHeight / 2) / 2
-                                        If mDir = 0 Then
+                                        If mDir = PipeAngles.Angle0 Then
                                             myPoints(1).X = myPipe.Pos - ((lLength / 2) / 2)
                                             myPoints(1).Y = (lHeight / 2) / 2
                                             myPoints(2).X = myPipe.Pos + ((lLength / 2) / 2)
@@ -418,7 +409,7 @@ Public Class PipeControl
                                     Else
                                         myPoints(0).Y = myPipe.Pos
                                         myPoints(0).X = (lWidth / 2) / 2
-                                        If mDir = 3 Then
+                                        If mDir = PipeAngles.Angle90 Then
                                             myPoints(1).Y = myPipe.Pos - ((lLength / 2) / 2)
                                             myPoints(1).X = (lWidth / 2) / 2
                                             myPoints(2).Y = myPipe.Pos + ((lLength / 2) / 2)
@@ -435,12 +426,12 @@ Public Class PipeControl
                                         End If
                                     End If
                                     grpDraw.FillPolygon(brush3, myPoints)
-                                Case 4
+                                Case PipeStyles.ScrewFeeder
                                     Dim myPoints(3) As PointF
                                     If mDir < 2 Then
                                         myPoints(0).X = myPipe.Pos
                                         myPoints(0).Y = (lHeight / 2) / 2
-                                        If mDir = 0 Then
+                                        If mDir = PipeAngles.Angle0 Then
                                             myPoints(1).X = myPipe.Pos - ((lLength / 2) / 2)
                                             myPoints(1).Y = (lHeight / 2) / 2
                                             myPoints(2).X = myPipe.Pos + ((lLength / 2) / 2)
@@ -458,7 +449,7 @@ Public Class PipeControl
                                     Else
                                         myPoints(0).Y = myPipe.Pos
                                         myPoints(0).X = (lWidth / 2) / 2
-                                        If mDir = 3 Then
+                                        If mDir = PipeAngles.Angle90 Then
                                             myPoints(1).Y = myPipe.Pos - ((lLength / 2) / 2)
                                             myPoints(1).X = (lWidth / 2) / 2
                                             myPoints(2).Y = myPipe.Pos + ((lLength / 2) / 2)
@@ -489,24 +480,20 @@ Public Class PipeControl
                         ' it leaves. It is dropped once it is a quarter thickness past the far
                         ' edge.
                         myPipe = myColl.Item(1)
-                        If mDir = 0 Then
+                        If mDir = PipeAngles.Angle0 Then
                             If myPipe.Pos > lWidth + CLng((lHeight / 2) / 2) Then
-                                Dim sKey As String = myPipe.key.ToString
                                 myColl.Remove(myPipe.key.ToString)
                             End If
-                        ElseIf mDir = 1 Then
+                        ElseIf mDir = PipeAngles.Angle180 Then
                             If myPipe.Pos < -CLng((lLength / 2) / 2) Then
-                                Dim sKey As String = myPipe.key.ToString
                                 myColl.Remove(myPipe.key.ToString)
                             End If
-                        ElseIf mDir = 2 Then
+                        ElseIf mDir = PipeAngles.Angle270 Then
                             If myPipe.Pos < -CLng((lLength / 2) / 2) Then
-                                Dim sKey As String = myPipe.key.ToString
                                 myColl.Remove(myPipe.key.ToString)
                             End If
-                        ElseIf mDir = 3 Then
+                        ElseIf mDir = PipeAngles.Angle90 Then
                             If myPipe.Pos > lHeight + CLng((lLength / 2) / 2) Then
-                                Dim sKey As String = myPipe.key.ToString
                                 myColl.Remove(myPipe.key.ToString)
                             End If
                         End If
@@ -514,38 +501,34 @@ Public Class PipeControl
                         ' newest has moved more than half a thickness in. This keeps the spacing
                         ' set during seeding.
                         myPipe = myColl.Item(myColl.Count)
-                        If mDir = 0 Then
+                        If mDir = PipeAngles.Angle0 Then
                             If myPipe.Pos > lLength / 2 Then
-                                Dim myNewPipe As New cPipe
+                                Dim myNewPipe As New Marker
                                 lkey += 1
-                                lValue = CLng(lStart + lOffset)
                                 myNewPipe.Pos = CLng(-(lLength / 2) + lPos)
                                 myNewPipe.key = lkey
                                 myColl.Add(myNewPipe, myNewPipe.key.ToString)
                             End If
-                        ElseIf mDir = 1 Then
+                        ElseIf mDir = PipeAngles.Angle180 Then
                             If myPipe.Pos < lWidth - lLength / 2 Then
-                                Dim myNewPipe As New cPipe
+                                Dim myNewPipe As New Marker
                                 lkey += 1
-                                lValue = CLng(lStart + lOffset)
                                 myNewPipe.Pos = CLng(lLength / 2 + lPos)
                                 myNewPipe.key = lkey
                                 myColl.Add(myNewPipe, myNewPipe.key.ToString)
                             End If
-                        ElseIf mDir = 2 Then
+                        ElseIf mDir = PipeAngles.Angle270 Then
                             If myPipe.Pos < lHeight - lLength / 2 Then
-                                Dim myNewPipe As New cPipe
+                                Dim myNewPipe As New Marker
                                 lkey += 1
-                                lValue = CLng(lStart + lOffset)
                                 myNewPipe.Pos = CLng(lLength / 2 + lPos)
                                 myNewPipe.key = lkey
                                 myColl.Add(myNewPipe, myNewPipe.key.ToString)
                             End If
-                        ElseIf mDir = 3 Then
+                        ElseIf mDir = PipeAngles.Angle90 Then
                             If myPipe.Pos > lLength / 2 Then
-                                Dim myNewPipe As New cPipe
+                                Dim myNewPipe As New Marker
                                 lkey += 1
-                                lValue = CLng(lStart + lOffset)
                                 myNewPipe.Pos = CLng(-(lLength / 2) + lPos)
                                 myNewPipe.key = lkey
                                 myColl.Add(myNewPipe, myNewPipe.key.ToString)
@@ -572,8 +555,8 @@ Public Class PipeControl
         Try
             ' The bitmap's Graphics is released before the bitmap is copied to the screen.
             grpDraw.Dispose()
-            myPoint.DrawImage(bmpDraw, 0, 0, Width, Height)
-            myPoint.Dispose()
+            screenGraphics.DrawImage(bmpDraw, 0, 0, Width, Height)
+            screenGraphics.Dispose()
         Catch
         End Try
         bmpDraw.Dispose()
@@ -587,7 +570,7 @@ Public Class PipeControl
     ''' negative or past the far edge while entering or leaving. key is its Collection key in
     ''' numeric form.
     ''' </summary>
-    Private Class cPipe
+    Private Class Marker
         Public Pos As Long
         Public key As Long
     End Class
@@ -640,7 +623,7 @@ Public Class PipeControl
 
 #End Region
 
-#Region " Backihide Properties "
+#Region " Hidden Properties "
 
     ''' <summary>
     ''' These overrides drop any value set and return the type's default. Browsable(False) keeps
@@ -711,98 +694,98 @@ Public Class PipeControl
             If MyCTL.IntersectsWith(FrmCTL) Then
                 ' The cast fails for anything that is not a PipeJoint; the Catch then leaves the
                 ' pipe where it is.
-                Dim myPipeSplit As PipeJoint = myControl
+                Dim myPipeJoint As PipeJoint = myControl
                 Select Case Angle
                     Case PipeAngles.Angle0, PipeAngles.Angle180
-                        If myPipeSplit.Angle = PipeJointAngles.Angle90 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
+                        If myPipeJoint.Angle = PipeJointAngles.Angle90 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
                                 ' Height is set before Top in each branch, and some Top values are
                                 ' computed from the new Height, so the order of these assignments
                                 ' matters. Each assignment moves or resizes the control and
                                 ' re-enters LocationChanged and Resize.
-                                Height = CInt(myPipeSplit.Height / 2.2)
+                                Height = CInt(myPipeJoint.Height / 2.2)
                                 ' Width - 1 makes the pipe overlap the joint's edge by one pixel.
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width - 1)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height / 1.8)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width - 1)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height / 1.8)
                             Else
-                                Height = CInt(myPipeSplit.Height / 1.5)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width - 1)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height / 3)
+                                Height = CInt(myPipeJoint.Height / 1.5)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width - 1)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height / 3)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle270 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Height = CInt(myPipeSplit.Height / 2.2)
-                                Left = CInt(myPipeSplit.Left - Width)
-                                Top = CInt(myPipeSplit.Top + Height * 0.1)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle270 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Height = CInt(myPipeJoint.Height / 2.2)
+                                Left = CInt(myPipeJoint.Left - Width)
+                                Top = CInt(myPipeJoint.Top + Height * 0.1)
                             Else
-                                Height = CInt(myPipeSplit.Height / 1.5)
-                                Left = CInt(myPipeSplit.Left - Width)
-                                Top = CInt(myPipeSplit.Top + Height * 0.1)
+                                Height = CInt(myPipeJoint.Height / 1.5)
+                                Left = CInt(myPipeJoint.Left - Width)
+                                Top = CInt(myPipeJoint.Top + Height * 0.1)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle0 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Height = CInt(myPipeSplit.Height / 2.2)
-                                Left = CInt(myPipeSplit.Left - Width)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height / 1.8)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle0 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Height = CInt(myPipeJoint.Height / 2.2)
+                                Left = CInt(myPipeJoint.Left - Width)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height / 1.8)
                             Else
-                                Height = CInt(myPipeSplit.Height / 1.5)
-                                Left = CInt(myPipeSplit.Left - Width)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height / 3)
+                                Height = CInt(myPipeJoint.Height / 1.5)
+                                Left = CInt(myPipeJoint.Left - Width)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height / 3)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle180 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Height = CInt(myPipeSplit.Height / 2.2)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width - 1)
-                                Top = CInt(myPipeSplit.Top + Height * 0.1)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle180 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Height = CInt(myPipeJoint.Height / 2.2)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width - 1)
+                                Top = CInt(myPipeJoint.Top + Height * 0.1)
                             Else
-                                Height = CInt(myPipeSplit.Height / 1.5)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width - 1)
-                                Top = CInt(myPipeSplit.Top + Height * 0.1)
+                                Height = CInt(myPipeJoint.Height / 1.5)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width - 1)
+                                Top = CInt(myPipeJoint.Top + Height * 0.1)
                             End If
                         End If
                     ' A vertical pipe takes its thickness in Width (/ 2.2 for Large, / 1.4
                     ' otherwise), and Top places it just above or below the joint.
                     Case PipeAngles.Angle270, PipeAngles.Angle90
-                        If myPipeSplit.Angle = PipeJointAngles.Angle270 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Width = CInt(myPipeSplit.Width / 2.2)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width / 1.8)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height)
+                        If myPipeJoint.Angle = PipeJointAngles.Angle270 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Width = CInt(myPipeJoint.Width / 2.2)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width / 1.8)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height)
                             Else
-                                Width = CInt(myPipeSplit.Width / 1.4)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width / 3.5)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height)
+                                Width = CInt(myPipeJoint.Width / 1.4)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width / 3.5)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle0 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Width = CInt(myPipeSplit.Width / 2.2)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width / 1.8)
-                                Top = CInt(myPipeSplit.Top - Height)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle0 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Width = CInt(myPipeJoint.Width / 2.2)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width / 1.8)
+                                Top = CInt(myPipeJoint.Top - Height)
                             Else
-                                Width = CInt(myPipeSplit.Width / 1.4)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width / 3.5)
-                                Top = CInt(myPipeSplit.Top - Height)
+                                Width = CInt(myPipeJoint.Width / 1.4)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width / 3.5)
+                                Top = CInt(myPipeJoint.Top - Height)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle90 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Width = CInt(myPipeSplit.Width / 2.2)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width * 0.02)
-                                Top = CInt(myPipeSplit.Top - Height)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle90 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Width = CInt(myPipeJoint.Width / 2.2)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width * 0.02)
+                                Top = CInt(myPipeJoint.Top - Height)
                             Else
-                                Width = CInt(myPipeSplit.Width / 1.4)
+                                Width = CInt(myPipeJoint.Width / 1.4)
                                 ' Left here is computed from the new Width set on the line before.
-                                Left = CInt(myPipeSplit.Left + Width * 0.1)
-                                Top = CInt(myPipeSplit.Top - Height)
+                                Left = CInt(myPipeJoint.Left + Width * 0.1)
+                                Top = CInt(myPipeJoint.Top - Height)
                             End If
-                        ElseIf myPipeSplit.Angle = PipeJointAngles.Angle180 Then
-                            If myPipeSplit.Style = PipeJointStyles.Large Then
-                                Width = CInt(myPipeSplit.Width / 2.2)
-                                Left = CInt(myPipeSplit.Left + myPipeSplit.Width * 0.02)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height)
+                        ElseIf myPipeJoint.Angle = PipeJointAngles.Angle180 Then
+                            If myPipeJoint.Style = PipeJointStyles.Large Then
+                                Width = CInt(myPipeJoint.Width / 2.2)
+                                Left = CInt(myPipeJoint.Left + myPipeJoint.Width * 0.02)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height)
                             Else
-                                Width = CInt(myPipeSplit.Width / 1.4)
-                                Left = CInt(myPipeSplit.Left + Width * 0.1)
-                                Top = CInt(myPipeSplit.Top + myPipeSplit.Height)
+                                Width = CInt(myPipeJoint.Width / 1.4)
+                                Left = CInt(myPipeJoint.Left + Width * 0.1)
+                                Top = CInt(myPipeJoint.Top + myPipeJoint.Height)
                             End If
                         End If
 
