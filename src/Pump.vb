@@ -9,13 +9,12 @@ Public Class Pump
         MyBase.New()
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        Dim b As [Boolean] = True
         ' UserPaint with DoubleBuffer stops the system from painting the background. ResizeRedraw
         ' repaints the whole control after every size change.
-        SetStyle(ControlStyles.SupportsTransparentBackColor, b)
-        SetStyle(ControlStyles.DoubleBuffer, b)
-        SetStyle(ControlStyles.UserPaint, b)
-        SetStyle(ControlStyles.ResizeRedraw, b)
+        SetStyle(ControlStyles.SupportsTransparentBackColor, True)
+        SetStyle(ControlStyles.DoubleBuffer, True)
+        SetStyle(ControlStyles.UserPaint, True)
+        SetStyle(ControlStyles.ResizeRedraw, True)
     End Sub
 
 #Region "Properties"
@@ -92,9 +91,9 @@ Public Class Pump
     Private WithEvents myTimer As New Timer
     Private WithEvents myLicense As License
     Private mAngle As Integer
-    Private lInnerColor As Color = Color.Lime
+    Private lRotorColor As Color = Color.Lime
     Private bOn As Boolean
-    Private LastAngle As Integer
+    Private rotorAngle As Integer
     Private bDisposed As Boolean
     Private bInvert As Boolean
     Private bExpired As Boolean
@@ -133,9 +132,9 @@ Public Property Invert() As Boolean
                         End If
                     Case PumpStyles.DoubleConnector
                         Select Case mAngle
-                            Case 0, 180
+                            Case PumpAngles.Angle0, PumpAngles.Angle180
                                 Me.Height = CInt(Me.Width / 2)
-                            Case 90, 270
+                            Case PumpAngles.Angle90, PumpAngles.Angle270
                                 Me.Width = CInt(Me.Height / 2)
                         End Select
                 End Select
@@ -168,10 +167,10 @@ Public Property Invert() As Boolean
     <System.ComponentModel.DescriptionAttribute("")> _
     Public Property RotorColor() As Color
         Get
-            Return lInnerColor
+            Return lRotorColor
         End Get
         Set(ByVal Value As Color)
-            lInnerColor = Value
+            lRotorColor = Value
             PaintBackground()
         End Set
     End Property
@@ -181,10 +180,10 @@ Public Property Invert() As Boolean
     <System.ComponentModel.CategoryAttribute("Appearance")> _
     Public Property Angle() As PumpAngles
         Get
-            Return CType(mAngle, PumpAngles)
+            Return mAngle
         End Get
         Set(ByVal Value As PumpAngles)
-            mAngle = CType(Value, Integer)
+            mAngle = Value
             ' Style's setter applies the shape rules along the new axis and repaints.
             Style = mStyle
         End Set
@@ -198,7 +197,7 @@ Public Property Invert() As Boolean
         If Not bLoaded Then
             Exit Sub
         End If
-        Dim bg As Image, CropBackgroundSingle As Rectangle, CropBackgroundDouble As Rectangle, RotorArea As Rectangle
+        Dim bg As Image, bodyRect As Rectangle, turnedBodyRect As Rectangle, RotorArea As Rectangle
         Try
             Select Case mStyle
             Case PumpStyles.SingleConnector
@@ -215,67 +214,61 @@ Public Property Invert() As Boolean
                 ' Moving the origin to the centre makes RotateTransform turn the body about the
                 ' middle of the control. The rectangles below are offset by minus half the size so
                 ' that the image stays centred.
-                bufferGraphics.TranslateTransform(CSng(Me.Width / 2.0!), CSng(Me.Height / 2.0!))
+                bufferGraphics.TranslateTransform(Me.Width / 2.0!, Me.Height / 2.0!)
                 ' mAngle is used as degrees here and is matched against 0, 90, 180 and 270 below.
                 ' Any other value leaves the body or rotor undrawn.
-                bufferGraphics.RotateTransform(CInt(mAngle))
+                bufferGraphics.RotateTransform(mAngle)
                 Dim a As New ImageAttributes
                 ' The body is tinted with ForeColor, which the designer sets to ControlDark. The
                 ' rotor gets RotorColor further down.
                 a.SetColorMatrix(Translate(Me.ForeColor.R, Me.ForeColor.G, Me.ForeColor.B))
                 Select Case mAngle
-                    Case 0, 180, 360
-                        CropBackgroundSingle = New Rectangle((0 - CInt(Me.Width / 2)), (0 - CInt(Me.Height / 2)), Me.Width, Me.Height)
-                        bufferGraphics.DrawImage(bg, CropBackgroundSingle, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel, a)
-                    Case 90, 270
+                    Case PumpAngles.Angle0, PumpAngles.Angle180, 360
+                        bodyRect = New Rectangle((0 - CInt(Me.Width / 2)), (0 - CInt(Me.Height / 2)), Me.Width, Me.Height)
+                        bufferGraphics.DrawImage(bg, bodyRect, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel, a)
+                    Case PumpAngles.Angle90, PumpAngles.Angle270
                         ' After a 90 or 270 degree turn, the rotated axes are swapped, so a Height
                         ' by Width rectangle fills the Width by Height control.
-                        CropBackgroundDouble = New Rectangle((0 - CInt(Me.Height / 2)), (0 - CInt(Me.Width / 2)), Me.Height, Me.Width)
-                        bufferGraphics.DrawImage(bg, CropBackgroundDouble, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel, a)
+                        turnedBodyRect = New Rectangle((0 - CInt(Me.Height / 2)), (0 - CInt(Me.Width / 2)), Me.Height, Me.Width)
+                        bufferGraphics.DrawImage(bg, turnedBodyRect, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel, a)
                 End Select
                 bufferGraphics.Dispose()
                 bg = PictureBox2.Image
-                Dim sngSize As Integer
-                If Me.Width > Me.Height Then
-                    sngSize = Me.Width
-                Else
-                    sngSize = Me.Height
-                End If
                 Select Case mStyle
                     Case PumpStyles.SingleConnector
                         Dim myBitmap As New Bitmap(CInt(Me.Width / 2), CInt(Me.Height / 2))
                         Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
 
                         bufferGraphics = Graphics.FromImage(myBitmap)
-                        bufferGraphics.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
+                        bufferGraphics.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
                         ' The rotor turns about the centre of its own bitmap. The bitmap is the
                         ' same size as the image, so the corners are clipped while it turns.
-                        bufferGraphics.RotateTransform(CInt(LastAngle))
+                        bufferGraphics.RotateTransform(rotorAngle)
                         bufferGraphics.DrawImage(bg, CropRotor, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel)
                         bufferGraphics.Dispose()
                         bg = myBitmap
                     Case PumpStyles.DoubleConnector
                         Select Case mAngle
-                            Case 0, 180
+                            Case PumpAngles.Angle0, PumpAngles.Angle180
                                 ' The Resize handler keeps this style at two to one, so Width/4 by
                                 ' Height/2 is square. For example, 200x100 gives a 50x50 rotor
                                 ' bitmap.
                                 Dim myBitmap As New Bitmap(CInt(Me.Width / 4), CInt(Me.Height / 2))
                                 Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
                                 bufferGraphics = Graphics.FromImage(myBitmap)
-                                bufferGraphics.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
-                                bufferGraphics.RotateTransform(CInt(LastAngle))
+                                bufferGraphics.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
+                                bufferGraphics.RotateTransform(rotorAngle)
                                 bufferGraphics.DrawImage(bg, CropRotor, 0, 0, bg.Width, bg.Height, GraphicsUnit.Pixel)
                                 bufferGraphics.Dispose()
                                 bg = myBitmap
-                            Case 90, 270
+                            Case PumpAngles.Angle90, PumpAngles.Angle270
                                 ' Here the control is tall, so Width/2 by Height/4 is square. For
                                 ' example, 100x200 gives 50x50.
                                 Dim myBitmap As New Bitmap(CInt(Me.Width / 2), CInt(Me.Height / 4))
                                 Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
                                 bufferGraphics = Graphics.FromImage(myBitmap)
-                                bufferGraphics.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
-                                bufferGraphics.RotateTransform(CInt(LastAngle))
+                                bufferGraphics.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
+                                bufferGraphics.RotateTransform(rotorAngle)
                                 bufferGraphics.DrawImage(bg, CropRotor, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel)
                                 bufferGraphics.Dispose()
                                 bg = myBitmap
@@ -288,33 +281,33 @@ Public Property Invert() As Boolean
                 Select Case mStyle
                     Case PumpStyles.SingleConnector
                         Select Case mAngle
-                            Case 0
+                            Case PumpAngles.Angle0
                                 ' The fractions put the rotor over the hub of the body for each
                                 ' angle. For a 100x100 control at angle 0, the 50x50 rotor bitmap
                                 ' lands at (24,30), size 25x25.
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.2387), CInt(Me.Height * 0.295), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                            Case 180
+                            Case PumpAngles.Angle180
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.51), CInt(Me.Height * 0.46), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                            Case 90
+                            Case PumpAngles.Angle90
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.46), CInt(Me.Height * 0.24), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                            Case 270
+                            Case PumpAngles.Angle270
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.29), CInt(Me.Height * 0.51), CInt(bg.Width / 2), CInt(bg.Height / 2))
                         End Select
                     Case PumpStyles.DoubleConnector
                         Select Case mAngle
-                            Case 0
+                            Case PumpAngles.Angle0
                                 ' For a 200x100 control at angle 0, the 50x50 rotor bitmap is
                                 ' drawn at (78,36), size 31x31.
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.39), CInt(Me.Height * 0.365), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                            Case 180
+                            Case PumpAngles.Angle180
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.45), CInt(Me.Height * 0.32), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                            Case 90
+                            Case PumpAngles.Angle90
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.32), CInt(Me.Height * 0.39), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                            Case 270
+                            Case PumpAngles.Angle270
                                 RotorArea = New Rectangle(CInt(Me.Width * 0.37), CInt(Me.Height * 0.45), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
                         End Select
                 End Select
-                With lInnerColor
+                With lRotorColor
                     a.SetColorMatrix(Translate(.R, .G, .B))
                 End With
 
@@ -354,40 +347,34 @@ Public Property Invert() As Boolean
         Try
             Dim bg As Image
             bg = PictureBox2.Image
-            Dim sngSize As Integer
-            If Me.Width > Me.Height Then
-                sngSize = Me.Width
-            Else
-                sngSize = Me.Height
-            End If
             Select Case mStyle
                 Case PumpStyles.SingleConnector
                     Dim myBitmap As New Bitmap(CInt(Me.Width / 2), CInt(Me.Height / 2))
                     Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
 
                     g = Graphics.FromImage(myBitmap)
-                    g.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
-                    g.RotateTransform(CInt(LastAngle))
+                    g.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
+                    g.RotateTransform(rotorAngle)
                     g.DrawImage(bg, CropRotor, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel)
                     g.Dispose()
                     bg = myBitmap
                 Case PumpStyles.DoubleConnector
                     Select Case mAngle
-                        Case 0, 180
+                        Case PumpAngles.Angle0, PumpAngles.Angle180
                             Dim myBitmap As New Bitmap(CInt(Me.Width / 4), CInt(Me.Height / 2))
                             Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
                             g = Graphics.FromImage(myBitmap)
-                            g.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
-                            g.RotateTransform(CInt(LastAngle))
+                            g.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
+                            g.RotateTransform(rotorAngle)
                             g.DrawImage(bg, CropRotor, 0, 0, bg.Width, bg.Height, GraphicsUnit.Pixel)
                             g.Dispose()
                             bg = myBitmap
-                        Case 90, 270
+                        Case PumpAngles.Angle90, PumpAngles.Angle270
                             Dim myBitmap As New Bitmap(CInt(Me.Width / 2), CInt(Me.Height / 4))
                             Dim CropRotor As New Rectangle(CInt((0 - myBitmap.Width) / 2), CInt((0 - myBitmap.Height) / 2), myBitmap.Width, myBitmap.Height)
                             g = Graphics.FromImage(myBitmap)
-                            g.TranslateTransform(CSng(myBitmap.Width / 2.0!), CSng(myBitmap.Height / 2.0!))
-                            g.RotateTransform(CInt(LastAngle))
+                            g.TranslateTransform(myBitmap.Width / 2.0!, myBitmap.Height / 2.0!)
+                            g.RotateTransform(rotorAngle)
                             g.DrawImage(bg, CropRotor, (0), (0), bg.Width, bg.Height, GraphicsUnit.Pixel)
                             g.Dispose()
                             bg = myBitmap
@@ -398,29 +385,29 @@ Public Property Invert() As Boolean
             Select Case mStyle
                 Case PumpStyles.SingleConnector
                     Select Case mAngle
-                        Case 0
+                        Case PumpAngles.Angle0
                             RotorArea = New Rectangle(CInt(Me.Width * 0.2387), CInt(Me.Height * 0.295), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                        Case 180
+                        Case PumpAngles.Angle180
                             RotorArea = New Rectangle(CInt(Me.Width * 0.51), CInt(Me.Height * 0.46), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                        Case 90
+                        Case PumpAngles.Angle90
                             RotorArea = New Rectangle(CInt(Me.Width * 0.46), CInt(Me.Height * 0.24), CInt(bg.Width / 2), CInt(bg.Height / 2))
-                        Case 270
+                        Case PumpAngles.Angle270
                             RotorArea = New Rectangle(CInt(Me.Width * 0.29), CInt(Me.Height * 0.51), CInt(bg.Width / 2), CInt(bg.Height / 2))
                     End Select
                 Case PumpStyles.DoubleConnector
                     Select Case mAngle
-                        Case 0
+                        Case PumpAngles.Angle0
                             RotorArea = New Rectangle(CInt(Me.Width * 0.39), CInt(Me.Height * 0.365), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                        Case 180
+                        Case PumpAngles.Angle180
                             RotorArea = New Rectangle(CInt(Me.Width * 0.45), CInt(Me.Height * 0.32), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                        Case 90
+                        Case PumpAngles.Angle90
                             RotorArea = New Rectangle(CInt(Me.Width * 0.32), CInt(Me.Height * 0.39), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
-                        Case 270
+                        Case PumpAngles.Angle270
                             RotorArea = New Rectangle(CInt(Me.Width * 0.37), CInt(Me.Height * 0.45), CInt(bg.Width / 1.6), CInt(bg.Height / 1.6))
                     End Select
             End Select
 
-            With lInnerColor
+            With lRotorColor
                 a.SetColorMatrix(Translate(.R, .G, .B))
             End With
 
@@ -467,9 +454,9 @@ Public Property Invert() As Boolean
                 End If
             Case PumpStyles.DoubleConnector
                 Select Case mAngle
-                    Case 0, 180
+                    Case PumpAngles.Angle0, PumpAngles.Angle180
                         Me.Height = CInt(Me.Width / 2)
-                    Case 90, 270
+                    Case PumpAngles.Angle90, PumpAngles.Angle270
                         Me.Width = CInt(Me.Height / 2)
                 End Select
         End Select
@@ -500,7 +487,7 @@ Public Property Invert() As Boolean
             myTimer.Enabled = False
             ' At 45 degrees every 125 ms the rotor steps eight times per turn, which is one full
             ' turn per second.
-            LastAngle = (LastAngle + 45) Mod 360
+            rotorAngle = (rotorAngle + 45) Mod 360
             PaintBackground()
         Catch
 
