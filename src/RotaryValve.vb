@@ -7,10 +7,10 @@ Public Class RotaryValve
     Dim mStyle As Integer
     Dim lOnColor As Color = Color.Lime
     Dim lOffColor As Color = Color.Red
-    Dim lInnerColor As Color = Color.Gray
+    Dim lRotorColor As Color = Color.Gray
     Dim bOn As Boolean
     Dim WithEvents myTimer As New Timer
-    Dim LastAngle As Integer
+    Dim rotorAngle As Integer
     Private bDisposed As Boolean
     Dim bInvert As Boolean
     Private WithEvents myLicense As License
@@ -77,10 +77,10 @@ Public Class RotaryValve
     <Description(""), Browsable(True), Category("Appearance")> _
     Public Property RotorColor As Color
         Get
-            Return lInnerColor
+            Return lRotorColor
         End Get
         Set(ByVal value As Color)
-            lInnerColor = value
+            lRotorColor = value
             PaintBackground()
         End Set
     End Property
@@ -123,14 +123,14 @@ Public Class RotaryValve
             Dim myAttributes As New ImageAttributes
             myAttributes.SetColorMatrix(Translate(Me.ForeColor.R, Me.ForeColor.G, Me.ForeColor.B))
             Select Case mAngle
-                Case 0, 180, 360
+                Case RotaryValveAngles.Angle0, RotaryValveAngles.Angle180, 360
                     Dim fRect As New Rectangle(0 - CInt(Me.Width / 2), 0 - CInt(Me.Height / 2), Me.Width, Me.Height)
-                    g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
-                Case 90, 270
+                    g.DrawImage(img, fRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, myAttributes)
+                Case RotaryValveAngles.Angle90, RotaryValveAngles.Angle270
                     ' At 90 and 270 the rotated image spans the control's height across and its
                     ' width down, so the sizes swap.
                     Dim fRect As New Rectangle(0 - CInt(Me.Height / 2), 0 - CInt(Me.Width / 2), Me.Height, Me.Width)
-                    g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
+                    g.DrawImage(img, fRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, myAttributes)
             End Select
             Dim fColor As Color
             If bOn = True Then
@@ -141,7 +141,7 @@ Public Class RotaryValve
             ' Second pass repaints only the band that shows the on or off colour, over the
             ' ForeColor body.
             myAttributes.SetColorMatrix(Translate(fColor.R, fColor.G, fColor.B))
-            If mAngle = 90 Or mAngle = 270 Then
+            If mAngle = RotaryValveAngles.Angle90 Or mAngle = RotaryValveAngles.Angle270 Then
                 Dim aRct As New Rectangle(0 - CInt(Me.Height / 2), 0 - CInt(Me.Width / 2), Me.Height, CInt(Me.Width * 0.2807))
                 g.SetClip(aRct)
             Else
@@ -154,13 +154,13 @@ Public Class RotaryValve
                 g.TranslateTransform(Me.Width / 2, Me.Height / 2)
             End If
             Select Case mAngle
-                Case 0, 180, 360
+                Case RotaryValveAngles.Angle0, RotaryValveAngles.Angle180, 360
                     ' Two pixels wider and one taller than the first pass, shifted up and left.
                     Dim fRect As New Rectangle(0 - CInt(Width / 2) - 2, 0 - CInt(Me.Height / 2) - 1, Me.Width + 2, Me.Height + 1)
-                    g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
-                Case 90, 270
+                    g.DrawImage(img, fRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, myAttributes)
+                Case RotaryValveAngles.Angle90, RotaryValveAngles.Angle270
                     Dim fRect As New Rectangle(0 - CInt(Me.Height / 2) - 2, 0 - CInt(Me.Width / 2) - 1, Me.Height + 2, Me.Width + 1)
-                    g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
+                    g.DrawImage(img, fRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, myAttributes)
             End Select
 
             g.Dispose()
@@ -183,8 +183,8 @@ Public Class RotaryValve
         bmp.Dispose()
     End Sub
     ''' <summary>
-    ''' The rotor is a square half the smaller side, e.g. 80x84 gives 40x40, turned by LastAngle. At
-    ''' 0 it sits in the lower half, at 180 the upper, at 90 the left, at 270 the right.
+    ''' The rotor is a square half the smaller side, e.g. 80x84 gives 40x40, turned by rotorAngle.
+    ''' At 0 it sits in the lower half, at 180 the upper, at 90 the left, at 270 the right.
     ''' </summary>
     Private Sub DrawRotor(Optional ByVal pg As Graphics = Nothing)
         Dim myAttributes As New ImageAttributes
@@ -203,29 +203,25 @@ Public Class RotaryValve
         Dim fRect As New Rectangle(CInt((0 - bmp.Width) / 2), CInt((0 - bmp.Height) / 2), bmp.Width, bmp.Height)
         g = Graphics.FromImage(bmp)
         g.TranslateTransform(bmp.Width / 2, bmp.Height / 2)
-        g.RotateTransform(LastAngle)
-        g.DrawImage(img, fRect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel)
+        g.RotateTransform(rotorAngle)
+        g.DrawImage(img, fRect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel)
         g.Dispose()
         img = bmp
         g = If(pg, Me.CreateGraphics)
         Select Case mAngle
-            Case 0
-                Dim aRect As New Rectangle(CInt(Me.Width / 2 - fWidth / 2 / 2), CInt(Me.Height / 2), CInt(fWidth / 2), CInt(fWidth / 2))
-                rect = aRect
-            Case 180
-                Dim aRect As New Rectangle(CInt(Me.Width / 2 - fWidth / 2 / 2), 0, CInt(fWidth / 2), CInt(fWidth / 2))
-                rect = aRect
-            Case 90
-                Dim aRect As New Rectangle(0, CInt(Me.Height / 2 - fWidth / 2 / 2), CInt(fWidth / 2), CInt(fWidth / 2))
-                rect = aRect
-            Case 270
-                Dim aRect As New Rectangle(CInt(Me.Width / 2), CInt(Me.Height / 2 - fWidth / 2 / 2), CInt(fWidth / 2), CInt(fWidth / 2))
-                rect = aRect
+            Case RotaryValveAngles.Angle0
+                rect = New Rectangle(CInt(Me.Width / 2 - fWidth / 2 / 2), CInt(Me.Height / 2), CInt(fWidth / 2), CInt(fWidth / 2))
+            Case RotaryValveAngles.Angle180
+                rect = New Rectangle(CInt(Me.Width / 2 - fWidth / 2 / 2), 0, CInt(fWidth / 2), CInt(fWidth / 2))
+            Case RotaryValveAngles.Angle90
+                rect = New Rectangle(0, CInt(Me.Height / 2 - fWidth / 2 / 2), CInt(fWidth / 2), CInt(fWidth / 2))
+            Case RotaryValveAngles.Angle270
+                rect = New Rectangle(CInt(Me.Width / 2), CInt(Me.Height / 2 - fWidth / 2 / 2), CInt(fWidth / 2), CInt(fWidth / 2))
         End Select
 
-        Dim fColor As Color = Me.lInnerColor
+        Dim fColor As Color = Me.lRotorColor
         myAttributes.SetColorMatrix(Translate(fColor.R, fColor.G, fColor.B))
-        g.DrawImage(img, rect, 0, 0, CInt(img.Width), CInt(img.Height), GraphicsUnit.Pixel, myAttributes)
+        g.DrawImage(img, rect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, myAttributes)
         If pg Is Nothing Then g.Dispose()
         bmp.Dispose()
         myAttributes.Dispose()
@@ -281,7 +277,7 @@ Public Class RotaryValve
         Try
             ' Off while drawing, so a slow draw cannot overlap the next tick.
             myTimer.Enabled = False
-            LastAngle = (LastAngle + 30) Mod 360
+            rotorAngle = (rotorAngle + 30) Mod 360
             If Not bExpired Then DrawRotor()
         Catch
         Finally
