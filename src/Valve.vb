@@ -116,61 +116,61 @@ Public Shadows Property OffColor() As Color
         If Not bLoaded Or Me.Width = 0 Or Me.Height = 0 Then Exit Sub
         Dim myImage As Image = PictureBox1.Image
         Dim newBitmap As New Bitmap(Me.Width, Me.Height)
-        Dim x As Graphics = Graphics.FromImage(newBitmap)
+        Dim bmpGraphics As Graphics = Graphics.FromImage(newBitmap)
         Dim g1 As Graphics = If(pg, Me.CreateGraphics)
         Dim rFill As Rectangle
-        Dim c As Color
+        Dim bandColor As Color
         If Not bExpired Then
             ' The origin is moved to the centre so the rotation turns the image about the middle
             ' of the control.
-            x.TranslateTransform(Me.Width / 2, Me.Height / 2)
-            x.RotateTransform(mAngle)
+            bmpGraphics.TranslateTransform(Me.Width / 2, Me.Height / 2)
+            bmpGraphics.RotateTransform(mAngle)
             Dim imgAttrib As New System.Drawing.Imaging.ImageAttributes
             imgAttrib.SetColorMatrix(Translate(Me.ForeColor.R, Me.ForeColor.G, Me.ForeColor.B))
 
             ' Only 0, 90, 180, 270 and 360 draw the body, and any other angle leaves it blank.
             Select Case mAngle
-                Case 0, 180, 360
+                Case ValveAngles.Angle0, ValveAngles.Angle180, 360
                     Dim rDest As New Rectangle(0 - CInt(Me.Width / 2) - 1, 0 - CInt(Me.Height / 2) - 1, Me.Width + 2, Me.Height + 1)
-                    x.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
+                    bmpGraphics.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
 
-                Case 90, 270
+                Case ValveAngles.Angle90, ValveAngles.Angle270
                     ' At 90 and 270 width and height are swapped because the rectangle is given in
                     ' the rotated frame.
                     Dim rDest As New Rectangle(0 - CInt(Me.Height / 2) - 1, 0 - CInt(Me.Width / 2) - 1, Me.Height + 1, Me.Width + 2)
-                    x.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
+                    bmpGraphics.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
             End Select
 
             ' The second pass repaints the image with the on or off tint, clipped to the band.
-            If bOn Then c = lOnColor Else c = lOffColor
+            If bOn Then bandColor = lOnColor Else bandColor = lOffColor
 
-            imgAttrib.SetColorMatrix(Translate(c.R, c.G, c.B))
-            If mAngle = 90 Or mAngle = 270 Then
+            imgAttrib.SetColorMatrix(Translate(bandColor.R, bandColor.G, bandColor.B))
+            If mAngle = ValveAngles.Angle90 Or mAngle = ValveAngles.Angle270 Then
                 ' The band is the first 28.07% of the image's length plus one pixel. At 92 pixels
                 ' this gives 92 * 0.2807 + 1 = 26.82, which becomes 27.
                 rFill = New Rectangle(0 - CInt(Me.Height / 2) - 1, 0 - CInt(Me.Width / 2) - 1, Me.Height + 1, Me.Width * 0.2807 + 1)
-                x.SetClip(rFill)
+                bmpGraphics.SetClip(rFill)
             Else
 
                 rFill = New Rectangle(0, 0, Me.Width, Me.Height * 0.2807 + 1)
 
                 ' The clip rectangle starts at the image's corner, so the origin is moved back for
                 ' SetClip and restored afterwards. The band therefore rotates with the image.
-                x.TranslateTransform(0 - Me.Width / 2, 0 - Me.Height / 2)
+                bmpGraphics.TranslateTransform(0 - Me.Width / 2, 0 - Me.Height / 2)
 
-                x.SetClip(rFill)
-                x.TranslateTransform(Me.Width / 2, Me.Height / 2)
+                bmpGraphics.SetClip(rFill)
+                bmpGraphics.TranslateTransform(Me.Width / 2, Me.Height / 2)
             End If
             Select Case mAngle
-                Case 0, 180, 360
+                Case ValveAngles.Angle0, ValveAngles.Angle180, 360
 
                     Dim rDest As New Rectangle(0 - CInt(Me.Width / 2), 0 - CInt(Me.Height / 2), Me.Width, Me.Height)
-                    x.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
+                    bmpGraphics.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
 
 
-                Case 90, 270
+                Case ValveAngles.Angle90, ValveAngles.Angle270
                     Dim rDest As New Rectangle(0 - CInt(Me.Height / 2), 0 - CInt(Me.Width / 2), Me.Height, Me.Width)
-                    x.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
+                    bmpGraphics.DrawImage(myImage, rDest, 0, 0, myImage.Width, myImage.Height, GraphicsUnit.Pixel, imgAttrib)
             End Select
             imgAttrib.Dispose()
 
@@ -180,16 +180,16 @@ Public Shadows Property OffColor() As Color
             Dim b1 = New SolidBrush(Color.Black)
             Dim b2 = New SolidBrush(Color.Red)
 
-            x.FillRectangle(b1, New RectangleF(0, 0, Me.Width, Me.Height))
+            bmpGraphics.FillRectangle(b1, New RectangleF(0, 0, Me.Width, Me.Height))
 
-            x.DrawString("DEMO EXPIRED", Me.Font, b2, 0, 0)
+            bmpGraphics.DrawString("DEMO EXPIRED", Me.Font, b2, 0, 0)
             b1.Dispose()
             b2.Dispose()
 
         End If
 
         ' The bitmap is copied to the screen in one call so the two passes never show half-drawn.
-        x.Dispose()
+        bmpGraphics.Dispose()
         g1.DrawImage(newBitmap, 0, 0, Me.Width, Me.Height)
         newBitmap.Dispose()
 
