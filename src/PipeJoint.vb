@@ -82,7 +82,7 @@ Public Class PipeJoint
      Description("")> _
     Public Property Style() As PipeJointStyles
         Get
-            Return CType(mStyle, PipeJointStyles)
+            Return mStyle
         End Get
         Set(ByVal Value As PipeJointStyles)
             mStyle = Value
@@ -114,24 +114,24 @@ Public Class PipeJoint
                 If Not bExpired Then
                     ' Moves the origin to the centre so the rotation below turns the image about
                     ' the control's middle; mAngle is read as degrees.
-                    .TranslateTransform(CType(Me.Width / 2, Single), CType(Me.Height / 2, Single))
+                    .TranslateTransform(Me.Width / 2, Me.Height / 2)
                     .RotateTransform(mAngle)
-                    Dim Attr As New Imaging.ImageAttributes()
-                    Attr.SetColorMatrix(Translate(tColor.R, tColor.G, tColor.B))
+                    Dim imgAttr As New Imaging.ImageAttributes()
+                    imgAttr.SetColorMatrix(Translate(tColor.R, tColor.G, tColor.B))
                     Select Case mAngle
-                        Case 0, 180, 360
+                        Case PipeJointAngles.Angle0, PipeJointAngles.Angle180, 360
                             ' The target runs one pixel past the left and top edges and two pixels
                             ' wider. For a 56x52 control it is (-29, -27, 58, 53).
-                            Dim Rect As Rectangle = New Rectangle(0 - CInt(Me.Width / 2) - 1, 0 - CInt(Me.Height / 2) - 1, Me.Width + 2, Me.Height + 1)
-                            .DrawImage(objImage, Rect, 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel, Attr)
-                        Case 90, 270
+                            Dim destRect As Rectangle = New Rectangle(0 - CInt(Me.Width / 2) - 1, 0 - CInt(Me.Height / 2) - 1, Me.Width + 2, Me.Height + 1)
+                            .DrawImage(objImage, destRect, 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel, imgAttr)
+                        Case PipeJointAngles.Angle90, PipeJointAngles.Angle270
                             ' At 90 and 270 degrees the rotated axes swap, so the height is used
                             ' as the width and the width as the height. Any other angle draws
                             ' nothing.
-                            Dim Rect As Rectangle = New Rectangle(0 - CInt(Me.Height / 2) - 1, 0 - CInt(Me.Width / 2) - 1, Me.Height + 2, Me.Width + 1)
-                            .DrawImage(objImage, Rect, 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel, Attr)
+                            Dim destRect As Rectangle = New Rectangle(0 - CInt(Me.Height / 2) - 1, 0 - CInt(Me.Width / 2) - 1, Me.Height + 2, Me.Width + 1)
+                            .DrawImage(objImage, destRect, 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel, imgAttr)
                     End Select
-                    Attr.Dispose()
+                    imgAttr.Dispose()
                 Else
                     ' Once expired, the elbow image is replaced by a black box with red text.
                     Dim brshBackground As New SolidBrush(Color.Black)
@@ -221,12 +221,12 @@ Public Class PipeJoint
                                             Me.Width = CInt(pipe.Height * 2.22)
                                             ' Starts one pixel before the pipe's right end so the
                                             ' two pieces overlap without a gap.
-                                            Me.Left = CInt(pipe.Left + pipe.Width - 1)
+                                            Me.Left = pipe.Left + pipe.Width - 1
                                             Me.Top = CInt(pipe.Top - pipe.Height - (pipe.Height * 0.2))
                                         Else
                                             Me.Height = CInt(pipe.Height * 1.5)
                                             Me.Width = CInt(pipe.Height * 1.5)
-                                            Me.Left = CInt(pipe.Left + pipe.Width - 1)
+                                            Me.Left = pipe.Left + pipe.Width - 1
                                             Me.Top = CInt(pipe.Top - (pipe.Height * 0.4))
                                         End If
                                     Else
@@ -249,19 +249,19 @@ Public Class PipeJoint
                                             Me.Width = CInt(pipe.Height * 2.22)
                                             ' Me.Width has already been resized above, so the
                                             ' elbow ends exactly at the pipe's left edge.
-                                            Me.Left = CInt(pipe.Left - Me.Width)
+                                            Me.Left = pipe.Left - Me.Width
                                             Me.Top = CInt(pipe.Top - pipe.Height - (pipe.Height * 0.2))
                                         Else
                                             Me.Height = CInt(pipe.Height * 1.5)
                                             Me.Width = CInt(pipe.Height * 1.5)
-                                            Me.Left = CInt(pipe.Left - Me.Width)
+                                            Me.Left = pipe.Left - Me.Width
                                             Me.Top = CInt(pipe.Top - (pipe.Height * 0.4))
                                         End If
                                     Else
                                         If mStyle = PipeJointStyles.Large Then
                                             Me.Height = CInt(pipe.Width * 2.15)
                                             Me.Width = CInt(pipe.Width * 2.15)
-                                            Me.Left = CInt(pipe.Left - 1)
+                                            Me.Left = pipe.Left - 1
                                             Me.Top = pipe.Top + pipe.Height
                                         Else
                                             Me.Height = CInt(pipe.Width * 1.4)
@@ -275,12 +275,12 @@ Public Class PipeJoint
                                         If mStyle = PipeJointStyles.Large Then
                                             Me.Height = CInt(pipe.Height * 2.22)
                                             Me.Width = CInt(pipe.Height * 2.22)
-                                            Me.Left = CInt(pipe.Left - Me.Width)
+                                            Me.Left = pipe.Left - Me.Width
                                             Me.Top = pipe.Top - 1
                                         Else
                                             Me.Height = CInt(pipe.Height * 1.4)
                                             Me.Width = CInt(pipe.Height * 1.4)
-                                            Me.Left = CInt(pipe.Left - Me.Width)
+                                            Me.Left = pipe.Left - Me.Width
                                             Me.Top = pipe.Top - 1
                                         End If
                                     Else
@@ -303,12 +303,12 @@ Public Class PipeJoint
                                         If mStyle = PipeJointStyles.Large Then
                                             Me.Height = CInt(pipe.Height * 2.22)
                                             Me.Width = CInt(pipe.Height * 2.22)
-                                            Me.Left = CInt(pipe.Left + pipe.Width - 1)
+                                            Me.Left = pipe.Left + pipe.Width - 1
                                             Me.Top = pipe.Top - 1
                                         Else
                                             Me.Height = CInt(pipe.Height * 1.4)
                                             Me.Width = CInt(pipe.Height * 1.4)
-                                            Me.Left = CInt(pipe.Left + pipe.Width - 1)
+                                            Me.Left = pipe.Left + pipe.Width - 1
                                             Me.Top = pipe.Top - 1
                                         End If
                                     Else
@@ -316,12 +316,12 @@ Public Class PipeJoint
                                             Me.Height = CInt(pipe.Width * 2.15)
                                             Me.Width = CInt(pipe.Width * 2.15)
                                             Me.Left = pipe.Left - (pipe.Width * 1.15)
-                                            Me.Top = CInt(pipe.Top - Me.Height)
+                                            Me.Top = pipe.Top - Me.Height
                                         Else
                                             Me.Height = CInt(pipe.Width * 1.4)
                                             Me.Width = CInt(pipe.Width * 1.4)
                                             Me.Left = pipe.Left - (pipe.Width * 0.35)
-                                            Me.Top = CInt(pipe.Top - Me.Height)
+                                            Me.Top = pipe.Top - Me.Height
                                         End If
                                     End If
                             End Select
