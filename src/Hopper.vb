@@ -4,7 +4,6 @@ Public Class Hopper
 
     Private WithEvents myLicense As alveMex.License
 
-    Private mCCColor As System.Drawing.Color = System.Drawing.Color.Black
     Private mVal As Double
     Private myHeight As Integer
     Private mSD As Integer
@@ -193,14 +192,14 @@ Public Class Hopper
 
             ' Create a rectangle off the center
             ' of the same size as the control.
-            Dim ugg As Rectangle = _
+            Dim destRect As Rectangle = _
             New Rectangle((-(CInt(myWidth / 2.0))), (-(CInt(myHeight / 2.0))), myWidth, myHeight)
 
             ia.SetColorMatrix(Translate(tColor.R, tColor.G, tColor.B, 0))
 
             ' The whole source image is stretched into the control, with the color shift applied.
             ' PictureBox1 is hidden and only supplies this image.
-            g.DrawImage(image, ugg, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, ia)
+            g.DrawImage(image, destRect, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, ia)
 
             g.Dispose()
 
@@ -245,48 +244,46 @@ Public Class Hopper
         Dim gg As Graphics = If(pg, Me.CreateGraphics())
 
         ' Outer Border
-        Dim br As Brush
-        Dim br2 As Brush
-        Dim br3 As Brush
+        Dim textBackBrush As Brush
+        Dim textBrush As Brush
+        Dim captionBrush As Brush
 
         ' The boxes span the middle three fifths of the width. For example, a width of 96 gives x
         ' = 19.2 and a width of 57.6.
-        Dim um As New RectangleF(Me.Width / 5, Me.Height / 5, Me.Width - ((Me.Width / 5 * 2)), Me.Font.Size * 1.5)
+        Dim textRect As New RectangleF(Me.Width / 5, Me.Height / 5, Me.Width - ((Me.Width / 5 * 2)), Me.Font.Size * 1.5)
         Dim txt As String = SigDigits(mSP, mSD) & " " & mySPSuffix
 
-        br = New SolidBrush(mTBColor)
-        br2 = New SolidBrush(mTColor)
-        br3 = New SolidBrush(Me.ForeColor)
+        textBackBrush = New SolidBrush(mTBColor)
+        textBrush = New SolidBrush(mTColor)
+        captionBrush = New SolidBrush(Me.ForeColor)
 
 
         If bSetpoint = True Then
 
-            gg.FillRectangle(br, um)
+            gg.FillRectangle(textBackBrush, textRect)
 
 
             ' This roughly centers the text by guessing each character at a third of the font
             ' size. For example, with width 96, font size 8.25 and "Actual", x = 48 - 16.5 = 31.5.
             ' Each caption sits one box height above its value.
-            gg.DrawString(mSPText, Me.Font, br3, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(mSPText) / 3)), CSng(Me.Height / 5) - (Me.Font.Size * 1.5))
-            gg.DrawString(txt, Me.Font, br2, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(txt) / 3)), CSng(Me.Height / 5))
+            gg.DrawString(mSPText, Me.Font, captionBrush, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(mSPText) / 3)), CSng(Me.Height / 5) - (Me.Font.Size * 1.5))
+            gg.DrawString(txt, Me.Font, textBrush, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(txt) / 3)), CSng(Me.Height / 5))
 
         End If
 
         txt = SigDigits(mVal, mSD) & " " & myActualSuffix
-        Dim Orientation = New System.Drawing.RectangleF
         ' The actual row sits at half the height; the setpoint row above it sits at one fifth.
-        um = New RectangleF(Me.Width / 5, Me.Height / 2, Me.Width - ((Me.Width / 5 * 2)), Me.Font.Size * 1.5)
-        Orientation = um
+        textRect = New RectangleF(Me.Width / 5, Me.Height / 2, Me.Width - ((Me.Width / 5 * 2)), Me.Font.Size * 1.5)
 
-        gg.FillRectangle(br, Orientation)
+        gg.FillRectangle(textBackBrush, textRect)
 
-        gg.DrawString(mActualText, Me.Font, br3, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(mActualText) / 3)), CSng(Me.Height / 2) - (Me.Font.Size * 1.5))
-        gg.DrawString(txt, Me.Font, br2, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(txt) / 3)), CSng(Me.Height / 2))
+        gg.DrawString(mActualText, Me.Font, captionBrush, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(mActualText) / 3)), CSng(Me.Height / 2) - (Me.Font.Size * 1.5))
+        gg.DrawString(txt, Me.Font, textBrush, CSng(Me.Width / 2) - (CSng(Me.Font.Size * Len(txt) / 3)), CSng(Me.Height / 2))
 
         If pg Is Nothing Then gg.Dispose()
-        br.Dispose()
-        br2.Dispose()
-        br3.Dispose()
+        textBackBrush.Dispose()
+        textBrush.Dispose()
+        captionBrush.Dispose()
 
     End Function
 
