@@ -4,7 +4,6 @@ Imports System.Drawing.Imaging
 
 Public Class RotaryValve
     Dim mAngle As Integer
-    Dim mStyle As Integer
     Dim lOnColor As Color = Color.Lime
     Dim lOffColor As Color = Color.Red
     Dim lRotorColor As Color = Color.Gray

@@ -8,7 +8,7 @@ Imports System.ComponentModel
 Public Class Valve
     Inherits System.Windows.Forms.UserControl
 
-    Private mAngle As Integer, mStyle As Integer
+    Private mAngle As Integer
     Dim lOnColor As Color = Color.Lime
     Dim lOffColor As Color = Color.Red
     Private bOn As Boolean, bExpired As Boolean

@@ -268,6 +268,4 @@ Public Class Writebox : Inherits TextBox
         End Try
     End Sub
 
-    Private myControl As Control
-
 End Class
