@@ -172,21 +172,21 @@ Public Class Slider
         ' MouseMove. A Y exactly on either bound matches no branch and leaves the value as is.
         If Y > mSliderHeight And Y < Me.Height - mSliderHeight * 2 Then
             mY = Y
-            Dim mSI As Double
-            mSI = Me.Height - (mSliderHeight * 3)
+            Dim trackLength As Double
+            trackLength = Me.Height - (mSliderHeight * 3)
             ' This is the inverse of the mapping in the Value setter. The top edge at y =
             ' SliderHeight gives Max, and y = Height - 2 * SliderHeight gives Min.
-            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
         ElseIf Y < mSliderHeight Then
             mY = mSliderHeight
-            Dim mSI As Double
-            mSI = Me.Height - (mSliderHeight * 3)
-            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+            Dim trackLength As Double
+            trackLength = Me.Height - (mSliderHeight * 3)
+            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
         ElseIf Y > Me.Height - mSliderHeight * 2 Then
             mY = Me.Height - mSliderHeight * 2
-            Dim mSI As Double
-            mSI = Me.Height - (mSliderHeight * 3)
-            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+            Dim trackLength As Double
+            trackLength = Me.Height - (mSliderHeight * 3)
+            Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
         End If
         PaintBackground()
     End Sub
@@ -204,20 +204,19 @@ Public Class Slider
 
             If Y > mSliderHeight And Y < Me.Height - mSliderHeight * 2 Then
                 mY = Y
-                Dim mSI As Double
-                mSI = Me.Height - (mSliderHeight * 3)
-                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+                Dim trackLength As Double
+                trackLength = Me.Height - (mSliderHeight * 3)
+                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
             ElseIf Y < mSliderHeight Then
                 mY = mSliderHeight
-                Dim mSI As Double
-                mSI = Me.Height - (mSliderHeight * 3)
-                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+                Dim trackLength As Double
+                trackLength = Me.Height - (mSliderHeight * 3)
+                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
             ElseIf Y > Me.Height - mSliderHeight * 2 Then
                 mY = Me.Height - mSliderHeight * 2
-                mY = Me.Height - mSliderHeight * 2
-                Dim mSI As Double
-                mSI = Me.Height - (mSliderHeight * 3)
-                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / mSI)) + mMin
+                Dim trackLength As Double
+                trackLength = Me.Height - (mSliderHeight * 3)
+                Value = mMax - mMin - ((mMax - mMin) * ((mY - mSliderHeight) / trackLength)) + mMin
             End If
         End If
         PaintBackground()
@@ -244,7 +243,7 @@ Public Class Slider
     End Sub
 
     Private Function SigDigits(ByVal inVal As Double, ByVal i As Integer) As String
-        SigDigits = inVal.ToString("F" & CStr(i))
+        SigDigits = inVal.ToString("F" & i)
     End Function
 
     ''' <summary>
