@@ -98,7 +98,7 @@ Public Class Motor
             ' The origin moves to the control centre before rotating, so the picture turns in
             ' place. The enum's numeric value is used as degrees.
             g.TranslateTransform(Me.Width / 2, Me.Height / 2)
-            g.RotateTransform(CInt(mAngle))
+            g.RotateTransform(mAngle)
             imgAtt = New ImageAttributes
             Select Case mAngle
                 ' Angles not listed in these cases draw nothing.
